@@ -448,7 +448,7 @@ Imports System.Windows.Forms
         Try
             ' Indexes and fields are added to the new definition before it is appended to the
             ' database, which is the order DAO requires for a new table.
-            ado_tabledef = ado_db(intDataBase).CreateTableDef(strTable)
+            ado_tabledef = ado_db(intDataBase).CreateTableDef(strTable, Reflection.Missing.Value, Reflection.Missing.Value, Reflection.Missing.Value)
             For Each IndexFrom As DAO.Index In ado_db(intFromDataBase).TableDefs.Item(strFromTable).Indexes
                 Dim IndexTo As DAO.Index = ado_tabledef.CreateIndex(IndexFrom.Name)
                 For Each FieldFrom As DAO.Field In IndexFrom.Fields
@@ -517,7 +517,7 @@ Imports System.Windows.Forms
 
             ' The definition stays pending in ado_tabledef until Append_TableDefs. CreateField and
             ' CreateIndex attach to this same object.
-            ado_tabledef = ado_db(intDataBase).CreateTableDef(strTable)
+            ado_tabledef = ado_db(intDataBase).CreateTableDef(strTable, Reflection.Missing.Value, Reflection.Missing.Value, Reflection.Missing.Value)
 
             If objAttributes Is Nothing Then
             Else
