@@ -1,0 +1,86 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Mono.Data.Sqlite
+
+''' <summary>
+''' Closes every window the library opens (its message boxes block under Xvfb) and keeps their
+''' texts (a message box keeps its message in a private field), while it is in use.
+''' </summary>
+Public NotInheritable Class MessageBoxCloser
+    Implements IDisposable
+    Public ReadOnly Texts As New List(Of String)
+    Private _running As Boolean = True
+    Private ReadOnly _thread As Thread
+
+    Public Sub New()
+        _thread = New Thread(AddressOf CloseForms) With {.IsBackground = True}
+        _thread.Start()
+    End Sub
+
+    Private Sub CloseForms()
+        Do While _running
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                Try
+                    form.Invoke(Sub()
+                                    SyncLock Texts
+                                        Texts.Add(String.Join(" ", form.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(form))))
+                                    End SyncLock
+                                    form.Close()
+                                End Sub)
+                Catch ex As InvalidOperationException
+                End Try
+            Next
+            Thread.Sleep(50)
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _running = False
+        _thread.Join()
+    End Sub
+End Class
+
+Public Module TestData
+    ''' <summary>A new empty folder for one test's files.</summary>
+    Public Function NewFolder() As String
+        Dim strPath As String = Path.Combine(Path.GetTempPath(), "gardetor-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(strPath)
+        Return strPath
+    End Function
+
+    ''' <summary>Makes a Jet database (SQLite under the stand-in) at the path and runs the statements in it.</summary>
+    Public Function MakeDatabase(ByVal strPath As String, ByVal ParamArray statements As String()) As String
+        Using cn As New SqliteConnection("Data Source=" & strPath)
+            cn.Open()
+            For Each strSQL As String In statements
+                Using cmd As New SqliteCommand(strSQL, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Return strPath
+    End Function
+
+    Public Function QueryScalar(ByVal strPath As String, ByVal strSQL As String) As Object
+        Using cn As New SqliteConnection("Data Source=" & strPath)
+            cn.Open()
+            Using cmd As New SqliteCommand(strSQL, cn)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>Whether the event log holds an entry with this id whose message holds the text.</summary>
+    Public Function EventLogged(ByVal intEventId As Integer, ByVal strMessage As String) As Boolean
+        Using log As New EventLog("Application")
+            Return log.Entries.Cast(Of EventLogEntry)().Any(Function(e) e.InstanceId = intEventId AndAlso e.Message.Contains(strMessage))
+        End Using
+    End Function
+
+    Public Function FileLogText() As String
+        Dim strPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SkLog.txt")
+        Return If(File.Exists(strPath), File.ReadAllText(strPath), "")
+    End Function
+End Module
