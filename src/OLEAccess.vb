@@ -31,6 +31,7 @@ Public Class OLEAccess
     Protected oleDataReader_Connection(838 - 1) As Integer
     Protected oleDataReader_EOFBOF(838 - 1) As Boolean
     Protected oleDataReader_UPDATE(838 - 1) As String
+    Protected oleDataReader_Command(838 - 1) As System.Data.OleDb.OleDbCommand
 
 #End Region
 
@@ -120,10 +121,10 @@ Public Class OLEAccess
                     Select Case intDatabase
                         Case 50 To 99
                             strTablePrefix = "T110"
-                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 0.ToString)
+                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 1.ToString)
                         Case 20 To 24
                             strTablePrefix = "T120"
-                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 0.ToString)
+                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 1.ToString)
                         Case Else
                     End Select
 
@@ -134,10 +135,10 @@ Public Class OLEAccess
                     Select Case intDatabase
                         Case 100 To 149
                             strTablePrefix = "T210"
-                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 0.ToString)
+                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 1.ToString)
                         Case 30 To 34
                             strTablePrefix = "T220"
-                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 0.ToString)
+                            blnExist = DBIndex_Field_Name.ContainsKey(strTablePrefix.ToLower() + vbCr + "Key00".ToLower() + vbCr + 1.ToString)
                         Case Else
                     End Select
 
@@ -572,7 +573,7 @@ Public Class OLEAccess
             End If
 
             oleDataReader(intRecordset) = oleCmd.ExecuteReader()
-            oleCmd.Dispose()
+            oleDataReader_Command(intRecordset) = oleCmd
 
             oleDataReader_EOFBOF(intRecordset) = Not oleDataReader(intRecordset).Read()
 
@@ -902,7 +903,7 @@ Public Class OLEAccess
             End If
 
             oleDataReader(intRecordset) = oleCmd.ExecuteReader()
-            oleCmd.Dispose()
+            oleDataReader_Command(intRecordset) = oleCmd
 
             oleDataReader_EOFBOF(intRecordset) = Not oleDataReader(intRecordset).Read()
 
@@ -1008,7 +1009,7 @@ Public Class OLEAccess
 
             oleDataReader(intRecordset) = oleCmd.ExecuteReader()
 
-            oleCmd.Dispose()
+            oleDataReader_Command(intRecordset) = oleCmd
 
             oleDataReader_EOFBOF(intRecordset) = Not oleDataReader(intRecordset).Read()
 
@@ -1130,6 +1131,9 @@ Public Class OLEAccess
                 Dim strSQL As String = oleDataReader_CommandText(intRecordset)
 
                 oleCmd.CommandText = strSQL
+                For Each oleParameter As System.Data.OleDb.OleDbParameter In oleDataReader_Command(intRecordset).Parameters
+                    oleCmd.Parameters.AddWithValue(oleParameter.ParameterName, oleParameter.Value)
+                Next
                 Dim oleDtr As System.Data.OleDb.OleDbDataReader = oleCmd.ExecuteReader
                 oleCmd.Dispose()
 
