@@ -174,6 +174,7 @@ Imports System.Windows.Forms
             ' The relative path "gi.dll.log" resolves against the process's current directory, not
             ' the DLL's folder. Lines are appended only while the speed-check flag is True.
             If bln速度チェックログ書出し Then File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "CreateWorkspace   " & intWorkspace & " " & strWorkspace & " " & strUserName & "" & Environment.NewLine)
+            ado_ws(intWorkspace) = ado_en.CreateWorkspace(strWorkspace, strUserName, strPassword, objUseType)
 
             CreateWorkspace = True
         Catch ex As Exception
@@ -335,6 +336,11 @@ Imports System.Windows.Forms
                 ' read this slot.
                 arrOleDbConnection(intDatabase) = objAccDBdb
             End If
+            ' In either mode the DAO database is opened through the workspace into ado_db and
+            ' registered as CreateDatabase does, for the Database_* and TableDef members.
+            ado_db(intDatabase) = ado_ws(intWorkspace).OpenDatabase(strDatabase, objOptions, objReadOnly, objConnect)
+            ado_database_workspace(intDatabase.ToString) = intWorkspace.ToString
+            ado_database_name(intDatabase.ToString) = strDatabase
             OpenDatabase = True
 
         Catch ex As Exception
@@ -1021,7 +1027,11 @@ Imports System.Windows.Forms
                                     Optional objLockEdit As Object = Nothing) As Boolean
         Try
 
-            ' No DAO recordset is opened here. The handle records its database number, the OleDb
+            ' The DAO recordset is opened and registered for the DAO members and Close_Database.
+            ado_rs(intRecordset) = ado_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
+            ado_recordset_name(intRecordset.ToString) = strRecordset
+            ado_recordset_database(intRecordset.ToString) = intDatabase.ToString
+            ' The handle also records its database number, the OleDb
             ' connection in that database slot, and the table name, and later Recordset_Index,
             ' Seek_Recordset and Recordset_Field_GetValue build their SQL from these.
             lstADO管理テーブル(intRecordset).intDatabase = intDatabase
@@ -1135,10 +1145,10 @@ Imports System.Windows.Forms
     'GET 探しているレコードを検索する処理のステータスを指定します。（読み取り専用)
     Public ReadOnly Property Recordset_NoMatch(intRecordset As Integer) As Boolean
         Get
-            ' Reading this property clears the EOF flag of the handle as a side effect, and the
-            ' result is always False.
+            ' Reading this property clears the EOF flag of the handle as a side effect. The result
+            ' is True when no row matches the keys of the last Seek.
             lstADO管理テーブル(intRecordset).EOF = False
-            Recordset_NoMatch = False
+            Recordset_NoMatch = Recordset_Field_GetValue(intRecordset, lstADO管理テーブル(intRecordset).arrIndexFieldName(0)) Is Nothing
         End Get
     End Property
 
@@ -1373,8 +1383,6 @@ Imports System.Windows.Forms
 
             Dim sqlReader = objCmd.ExecuteReader()
 
-            sqlReader.Read()
-            sqlReader.Read()
             While sqlReader.Read()
                 Return sqlReader.Item(strField)
             End While

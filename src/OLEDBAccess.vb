@@ -100,6 +100,7 @@ Public Class OLEDBAccess
             ' The log path is relative, so the file is written to the process's current directory.
             ' Milliseconds are not zero-padded; 5 ms is written as ":5" after the seconds.
             If bln速度チェックログ書出し Then System.IO.File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "CreateWorkspace   " & intWorkspace & " " & strWorkspace & " " & strUserName & Environment.NewLine)
+            ado_ws(intWorkspace) = ado_en.CreateWorkspace(strWorkspace, strUserName, strPassword, objUseType)
             Return True
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 1)
@@ -199,9 +200,12 @@ Public Class OLEDBAccess
             strConnection = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & strDatabase & ";Password=YOUR_PASSWORD;User ID=CTﾕｰｻﾞｰ;Jet OLEDB:System database=C:\ct\sys\CTsys.mdw" & strPwd
             objOleDbConnection.ConnectionString = strConnection
             objOleDbConnection.Open()
-            ' OpenDatabase fills only this OLE DB slot. The ado_db slot used by the TableDefs,
-            ' QueryDefs and Recordsets members is filled by CreateDatabase.
+            ' Besides this OLE DB slot, the DAO database of the same file is opened through the
+            ' workspace into ado_db, for the TableDefs, QueryDefs and Recordsets members.
             arrOleDbConnection(intDatabase) = objOleDbConnection
+            ado_db(intDatabase) = ado_ws(intWorkspace).OpenDatabase(strDatabase, objOptions, objReadOnly, objConnect)
+            ado_database_workspace(intDatabase.ToString) = intWorkspace.ToString
+            ado_database_name(intDatabase.ToString) = strDatabase
             Return True
         Catch ex As Exception
             MessageBox.Show("失敗！")
@@ -730,8 +734,12 @@ Public Class OLEDBAccess
     Public Function OpenRecordset(ByVal intRecordset As Integer, ByVal intDatabase As Integer, ByVal strRecordset As String, Optional ByVal objType As Object = Nothing, Optional ByVal objOptions As Object = Nothing, Optional ByVal objLockEdit As Object = Nothing) As Boolean
         Dim strIndexFieldname() As String
         Try
-            ' No DAO recordset is opened. The slot only records the database number, its OLE DB
-            ' connection and the table name, which later queries use.
+            ' The DAO recordset is opened and registered for the DAO members and Close_Database;
+            ' the slot records the database number, its OLE DB connection and the table name,
+            ' which later queries use.
+            ado_rs(intRecordset) = ado_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
+            ado_recordset_name(intRecordset.ToString) = strRecordset
+            ado_recordset_database(intRecordset.ToString) = intDatabase.ToString
             lstADO管理テーブル(intRecordset).intDatabase = intDatabase
             ' The connection is taken from the slot OpenDatabase filled for the same database
             ' number. OpenDatabase must therefore run first, or the connection is Nothing.
@@ -807,10 +815,10 @@ Public Class OLEDBAccess
 
     Public ReadOnly Property Recordset_NoMatch(ByVal intRecordset As Integer) As Boolean
         Get
-            ' Reading NoMatch also clears the EOF flag and always reports a match. When no row
-            ' qualifies, Recordset_Field_GetValue returns Nothing.
+            ' Reading NoMatch also clears the EOF flag. No row qualifies for the keys of the last
+            ' Seek when Recordset_Field_GetValue returns Nothing for the first index field.
             lstADO管理テーブル(intRecordset).EOF = False
-            Return False
+            Return Recordset_Field_GetValue(intRecordset, lstADO管理テーブル(intRecordset).arrIndexFieldName(0)) Is Nothing
         End Get
     End Property
 

@@ -7,7 +7,7 @@ Namespace Global.DAO
     ''' the order they were appended.
     ''' </summary>
     Public Class DaoCollection
-        Implements Fields, Indexes, Properties, Databases, Containers, Documents, QueryDefs, Errors
+        Implements Fields, Indexes, Properties, Databases, Containers, Documents, QueryDefs, Errors, IEnumerable
         Friend ReadOnly Items As New List(Of Object)
 
         Public ReadOnly Property Count As Short Implements _Collection.Count, Errors.Count
@@ -17,7 +17,7 @@ Namespace Global.DAO
         End Property
 
         ''' <summary>Walks a copy, so an item may be closed or deleted on the way.</summary>
-        Public Function GetEnumerator() As IEnumerator Implements _Collection.GetEnumerator, Fields.GetEnumerator, Indexes.GetEnumerator, Properties.GetEnumerator, Databases.GetEnumerator, QueryDefs.GetEnumerator
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator, _Collection.GetEnumerator, Fields.GetEnumerator, Indexes.GetEnumerator, Properties.GetEnumerator, Databases.GetEnumerator, QueryDefs.GetEnumerator
             Return Items.ToArray().GetEnumerator()
         End Function
 
@@ -45,6 +45,13 @@ Namespace Global.DAO
             If item Is Nothing Then DBEngine.Fail(9, "Item " & CStr(vItem) & " is not in the collection.")
             Return item
         End Function
+
+        ''' <summary>The default member, for late-bound callers.</summary>
+        Default Public ReadOnly Property Item(ByVal vItem As Object) As Object
+            Get
+                Return GetItem(vItem)
+            End Get
+        End Property
 
         Private ReadOnly Property FieldsItem(ByVal vItem As Object) As Field Implements Fields.Item
             Get
@@ -98,7 +105,7 @@ Namespace Global.DAO
     Public Class TableDefs
         Inherits DaoCollection
 
-        Default Public ReadOnly Property Item(ByVal vItem As Object) As TableDef
+        Default Public Shadows ReadOnly Property Item(ByVal vItem As Object) As TableDef
             Get
                 Return GetItem(vItem)
             End Get
@@ -112,7 +119,7 @@ Namespace Global.DAO
     Public Class Recordsets
         Inherits DaoCollection
 
-        Default Public ReadOnly Property Item(ByVal vItem As Object) As Recordset
+        Default Public Shadows ReadOnly Property Item(ByVal vItem As Object) As Recordset
             Get
                 Return GetItem(vItem)
             End Get

@@ -1,0 +1,184 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>A caller's ADOAccess on Jet files: it sets the protected switch to OLE DB.</summary>
+Public Class JetADOAccess
+    Inherits gardetor.ADOAccess
+
+    Public Sub New()
+        _blnSQLClient_OLEDB = False
+    End Sub
+End Class
+
+''' <summary>
+''' OLEDBAccess and ADOAccess are near twins with the same members: each test runs on both, the
+''' second through its Jet subclass, called late-bound as a COM caller does.
+''' </summary>
+Public Class DAOWrapperTests
+    Implements IDisposable
+    Private ReadOnly _folder As String = NewFolder()
+    Private ReadOnly _data As String
+    Private ReadOnly _closer As New MessageBoxCloser
+
+    Public Sub New()
+        _data = MakeDatabase(Path.Combine(_folder, "data.mdb"),
+                             "CREATE TABLE T010 (a001 TEXT, l002 INTEGER, o004 DOUBLE)",
+                             "CREATE INDEX Key00 ON T010 (a001, l002)",
+                             "INSERT INTO T010 VALUES ('a', 1, 1.5)", "INSERT INTO T010 VALUES ('c', 3, 4.5)",
+                             "INSERT INTO T010 VALUES ('b', 1, 3.5)", "INSERT INTO T010 VALUES ('a', 2, 2.5)")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _closer.Dispose()
+    End Sub
+
+    ''' <summary>A new wrapper with workspace 0 and the Jet file open as database 0.</summary>
+    Private Function Opened(ByVal wrapper As Type) As Object
+        Dim access As Object = Activator.CreateInstance(wrapper)
+        Assert.True(access.CreateWorkspace(0, "ws" & wrapper.Name, "admin", ""))
+        Assert.True(access.OpenDatabase(0, 0, _data))
+        Return access
+    End Function
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub WorkspaceKeepsItsNameDatabasesAndTransactions(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        Assert.Equal("ws" & wrapper.Name, access.Workspace_Name(0))
+        Assert.Equal(_data, access.Workspace_Databases(0)(0).Name)
+        access.BeginTrans_Workspace(0)
+        access.CommitTrans_Workspace(0)
+        access.BeginTrans_Workspace(0)
+        access.Rollback_Workspace(0)
+        Assert.ThrowsAny(Of Exception)(Sub() access.Rollback_Workspace(0))
+        Assert.Equal(1S, access.Errors_Count)
+        Assert.Equal(5, access.Errors_Number)
+        Assert.Contains("No transaction", access.Errors(0).Description)
+        access.SystemDB = "system.mdw"
+        Assert.Equal("system.mdw", access.SystemDB)
+        access.Close_Workspace(0)
+    End Sub
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub OpenDatabaseExecutesAndCloseDatabaseClosesItsRecordsets(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        access.Execute_Database(0, "INSERT INTO T010 VALUES ('d', 4, 5.5)")
+        Assert.Equal(5L, QueryScalar(_data, "SELECT COUNT(*) FROM T010"))
+        Assert.Equal(_data, access.Database_Name(0))
+        Assert.Equal(0S, access.Database_TableDefs(0).Count)
+        Assert.Equal(0S, access.Database_QueryDefs(0).Count)
+        Assert.Equal(0S, access.Database_Containers(0).Count)
+        Assert.True(access.OpenRecordset(1, 0, "T010"))
+        Assert.True(access.OpenRecordset(2, 0, "T010"))
+        Dim recordsets As Object = access.Database_Recordsets(0)
+        Assert.Equal(2S, recordsets.Count)
+        access.Close_Database(0)
+        Assert.Equal(0S, recordsets.Count)
+    End Sub
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub SeekAndGetValueAnswerTheFirstMatchingRow(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        Assert.True(access.OpenRecordset(1, 0, "T010"))
+        access.Recordset_Index(1) = "Key00"
+        access.Seek_Recordset(1, "=", "a", 2)
+        Assert.False(access.Recordset_NoMatch(1))
+        Assert.Equal(2.5, access.Recordset_Field_GetValue(1, "o004"))
+        access.Seek_Recordset(1, ">=", "c", 0)
+        Assert.Equal("c", access.Recordset_Field_GetValue(1, "a001"))
+        access.Seek_Recordset(1, "=", "z", 9)
+        Assert.True(access.Recordset_NoMatch(1))
+        Assert.Null(access.Recordset_Field_GetValue(1, "o004"))
+        access.MoveFirst_Recordset(1)
+        Assert.False(access.Recordset_EOF(1))
+        access.MoveNext_Recordset(1)
+        Assert.True(access.Recordset_EOF(1))
+    End Sub
+
+    <Fact>
+    Public Sub GetValueWhereTellsWhetherTheRecordsetsTableHasTheRow()
+        Dim access As Object = Opened(GetType(gardetor.OLEDBAccess))
+        Assert.True(access.OpenRecordset(1, 0, "T010"))
+        Assert.True(access.Recordset_Field_GetValue_WHERE(1, "a001", "b", "l002", "1", "", "", "", ""))
+        Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a001", "b", "l002", "2", "", "", "", ""))
+    End Sub
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub DefinitionsGoThroughTheDAOEngine(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        Assert.True(access.CreateDatabase(5, 0, Path.Combine(_folder, "def5.mdb"), ";LANGID=0x0411"))
+        Assert.True(access.CreateDatabase(6, 0, Path.Combine(_folder, "def6.mdb"), ";LANGID=0x0411"))
+        Assert.True(access.CreateTableDef(5, "T500"))
+        Assert.True(access.CreateField("a001", 10, 20))
+        access.Fields_AllowZeroLength = True
+        access.Append_Fields()
+        Assert.True(access.CreateField("l002", 4))
+        access.Append_Fields()
+        Assert.True(access.CreateIndex("Key00"))
+        Assert.True(access.CreateIndexField("a001"))
+        access.Append_IndexFields()
+        access.Indexes_Primary = True
+        access.Indexes_Unique = True
+        Assert.Equal("Key00", access.Indexes_Name)
+        access.Append_Indexes()
+        access.Append_TableDefs(5)
+        Assert.True(access.CreateProperty(5, "T500", "Description", 10, "items"))
+        access.Append_Properties(5, "T500")
+        Assert.True(access.TableDefs_Property_SetValue(5, "T500", "Description", "all items"))
+        Assert.Equal("all items", access.TableDefs_Property_GetValue(5, "T500", "Description"))
+        Assert.Equal("T500", access.TableDefs_Name(5, "T500"))
+        Assert.Equal(20, access.TableDefs_Fields_Size(5, "T500", "a001"))
+        Assert.Equal(10S, access.TableDefs_Fields_Type(5, "T500", "a001"))
+        Assert.True(access.TableDefs_Fields_AllowZeroLength(5, "T500", "a001"))
+        Assert.True(access.TableDefs_Indexes(5, "T500")("Key00").Primary)
+
+        Assert.True(access.CreateTableDef_CopyFrom(6, "T600", 5, "T500"))
+        Assert.Equal({"a001", "l002"}, DirectCast(access.TableDefs_Fields(6, "T600"), IEnumerable).Cast(Of Object)().Select(Function(f) CStr(f.Name)))
+        Assert.True(access.TableDefs_Fields_AllowZeroLength(6, "T600", "a001"))
+        Assert.Equal("all items", access.TableDefs_Property_GetValue(6, "T600", "Description"))
+        Assert.True(access.CreateTableDef(6, "T601"))
+        access.Append_TableDefs(6)
+        Assert.True(access.CreateIndex_CopyFrom(6, "T601", 5, "T500"))
+        Assert.True(access.TableDefs_Indexes(6, "T601")("Key00").Unique)
+
+        access.Delete_Properties(5, "T500", "Description")
+        Assert.Equal(0S, access.TableDefs_Properties(5, "T500").Count)
+        access.Delete_Fields(5, "T500", "l002")
+        access.Delete_Indexes(5, "T500", "Key00")
+        Assert.Equal(1S, access.TableDefs_Fields(5, "T500").Count)
+        Assert.Equal(0S, access.TableDefs_Indexes(5, "T500").Count)
+        access.Delete_TableDef(6, "T601")
+        access.Refresh_TableDefs(6)
+        Assert.Equal(1S, access.Database_TableDefs(6).Count)
+
+        Assert.True(access.CreateQueryDef(5, "Q500", "SELECT a001 FROM T500"))
+        Assert.Equal(0, access.QueryDefs_RecordCount(5, "Q500"))
+        access.Delete_QueryDef(5, "Q500")
+        Assert.Equal(0S, access.Database_QueryDefs(5).Count)
+    End Sub
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub RecordsetMembersComeFromTheDAORecordset(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        Assert.True(access.CreateTableDef(0, "T010"))
+        Assert.True(access.CreateField("a001", 10, 20))
+        access.Append_Fields()
+        access.Append_TableDefs(0)
+        Assert.True(access.OpenRecordset(1, 0, "T010", DAO.RecordsetTypeEnum.dbOpenDynaset))
+        Assert.Equal(CShort(DAO.RecordsetTypeEnum.dbOpenDynaset), access.Recordset_Type(1))
+        Assert.Equal("T010", access.Recordset_Name(1))
+        Assert.Equal(1S, access.Recordset_Fields(1).Count)
+        Assert.Equal(20, access.Recordset_Fields_Size(1, "a001"))
+        Assert.Equal(10S, access.Recordset_Fields_Type(1, "a001"))
+        Assert.Equal(0, access.Recordset_Fields_FieldSize(1, "a001"))
+        Assert.Equal(0, access.Recordset_RecordCount(1))
+        Assert.True(access.Recordset_BOF(1))
+        Assert.Empty(access.Recordset_LastModified(1))
+        Assert.Empty(access.Recordset_Bookmark(1))
+        access.MovePrevious_Recordset(1)
+        access.FindFirst_Recordset(1, "a001 = 'a'")
+        access.Edit_Recordset(1)
+        If wrapper Is GetType(gardetor.OLEDBAccess) Then access.MoveLast_Recordset(1)
+        access.Close_Recordset(1)
+        Assert.Equal(0S, access.Database_Recordsets(0).Count)
+    End Sub
+End Class
