@@ -130,7 +130,7 @@ Public Class OLEAccessTests
             Dim ex = Assert.ThrowsAny(Of Exception)(Sub() _access.Seek_Recordset(3, "=", "a"))
             Assert.True(EventLogged(1, ex.Message))
             Assert.Contains(vbTab & "Warning" & vbTab & "1" & vbTab & ex.Message, FileLogText())
-            Assert.Contains(closer.Texts, Function(text) text.Contains(ex.Message))
+            Assert.Contains(MessageBoxCloser.Texts, Function(text) text.Contains(ex.Message))
         End Using
     End Sub
 End Class

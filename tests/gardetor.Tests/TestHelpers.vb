@@ -10,7 +10,8 @@ Imports Mono.Data.Sqlite
 ''' </summary>
 Public NotInheritable Class MessageBoxCloser
     Implements IDisposable
-    Public ReadOnly Texts As New List(Of String)
+    ''' <summary>The texts of every closer, since another test's closer may close the box first.</summary>
+    Public Shared ReadOnly Texts As New List(Of String)
     Private _running As Boolean = True
     Private ReadOnly _thread As Thread
 
