@@ -182,3 +182,34 @@ Public Class DAOWrapperTests
         Assert.Equal(0S, access.Database_Recordsets(0).Count)
     End Sub
 End Class
+
+''' <summary>ADOAccess in its default mode, on SQL Server (the stand-in) and its catalog ctsys.</summary>
+<Collection("SQL Server")>
+Public Class ADOAccessSqlServerTests
+    Implements IDisposable
+    Private ReadOnly _closer As New MessageBoxCloser
+
+    Public Sub New(ByVal server As SqlServerFixture)
+        Dim setup As New gardetor.SQLAccess
+        Assert.True(setup.OpenDatabase(0, 0, Path.Combine(server.DataFolder, "ctsys.mdf"), Nothing, Nothing, "", "", "", ""))
+        setup.Execute_Database(0, "DROP TABLE IF EXISTS lock; CREATE TABLE lock (a001 nvarchar(10), a002 nvarchar(10)); INSERT INTO lock VALUES ('u1', 'T010'); INSERT INTO lock VALUES ('u2', 'T020')")
+        setup.Close_Database(0)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _closer.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DefaultModeOpensCtsysAndLooksUpTheLockTable()
+        Dim access As Object = New gardetor.ADOAccess
+        Assert.True(access.CreateWorkspace(0, "ws", "sa", ""))
+        Assert.True(access.OpenDatabase(0, 0, "ctsys"))
+        Assert.Equal("ctsys", access.Database_Name(0))
+        Assert.True(access.OpenRecordset(1, 0, "lock"))
+        Assert.True(access.Recordset_Field_GetValue_WHERE(1, "a001", "u2", "a002", "T020", "", "", "", ""))
+        Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a001", "u2", "a002", "T010", "", "", "", ""))
+        access.Close_Database(0)
+        Assert.Equal(0S, access.Workspace_Databases(0)(0).Recordsets.Count)
+    End Sub
+End Class
