@@ -6,9 +6,7 @@ Public Class AccessManagerTests
         Dim access As New gardetor.SQLAccess
         Using closer As New MessageBoxCloser
             Dim ex = Assert.ThrowsAny(Of Exception)(Function() access.OpenDatabase(0, 0, "nocatalog.mdf", Nothing, Nothing, "", "127.0.0.1,1", "", ""))
-            Assert.True(EventLogged(0, ex.Message))
-            Assert.Contains(vbTab & "Warning" & vbTab & "0" & vbTab & ex.Message, FileLogText())
-            Assert.Contains(MessageBoxCloser.Texts, Function(text) text.Contains(ex.Message))
+            AssertLoggedThreeWays(ex, 0)
         End Using
     End Sub
 End Class

@@ -128,9 +128,7 @@ Public Class OLEAccessTests
         _access.Recordset_Index(3) = "Key00"
         Using closer As New MessageBoxCloser
             Dim ex = Assert.ThrowsAny(Of Exception)(Sub() _access.Seek_Recordset(3, "=", "a"))
-            Assert.True(EventLogged(1, ex.Message))
-            Assert.Contains(vbTab & "Warning" & vbTab & "1" & vbTab & ex.Message, FileLogText())
-            Assert.Contains(MessageBoxCloser.Texts, Function(text) text.Contains(ex.Message))
+            AssertLoggedThreeWays(ex, 1)
         End Using
     End Sub
 End Class

@@ -56,6 +56,22 @@ Public Class SQLAccessTests
     End Sub
 
     <Fact>
+    Public Sub DatabasesOfOneFamilyShareTheFirstOnesIndexColumns()
+        For intDatabase As Integer = 50 To 52
+            Dim strDatabase As String = _database.Replace(".mdf", "_" & intDatabase & ".mdf")
+            Dim setup As New gardetor.SQLAccess
+            Assert.True(setup.OpenDatabase(0, 0, strDatabase, Nothing, Nothing, "", "", "", ""))
+            setup.Execute_Database(0, "CREATE TABLE T110 (A000 nvarchar(10), L001 int); CREATE UNIQUE INDEX aaaaaT110_PK ON T110 (A000); INSERT INTO T110 VALUES ('k', " & intDatabase & ")")
+            setup.Close_Database(0)
+            Assert.True(_access.OpenDatabase(intDatabase, 0, strDatabase, Nothing, Nothing, "SKDATB0820", "", "", ""))
+            Assert.True(_access.OpenRecordset(intDatabase, intDatabase, "T110"))
+            _access.Recordset_Index(intDatabase) = "Key00"
+            _access.Seek_Recordset(intDatabase, "=", "k")
+            Assert.Equal(intDatabase, _access.Recordset_Field_GetValue(intDatabase, "L001"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SeekComparesTheIndexKeysInIndexOrder()
         _access.Seek_Recordset(1, "=", 1, 1, 1, 2)
         Assert.False(_access.get_Recordset_NoMatch(1))
@@ -209,8 +225,6 @@ Public Class SQLAccessTests
     Public Sub ExecuteDatabaseErrorShowsLogsAndThrows()
         Dim ex = Assert.Throws(Of ApplicationException)(Function() _access.Execute_Database(0, "UPDATE T404 SET A001 = 'x'"))
         Assert.Contains("T404", ex.Message)
-        Assert.True(EventLogged(0, ex.Message))
-        Assert.Contains(vbTab & "Warning" & vbTab & "0" & vbTab & ex.Message, FileLogText())
-        Assert.Contains(MessageBoxCloser.Texts, Function(text) text.Contains(ex.Message))
+        AssertLoggedThreeWays(ex, 0)
     End Sub
 End Class

@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 Imports Mono.Data.Sqlite
+Imports Xunit
 
 ''' <summary>
 ''' Closes every window the library opens (its message boxes block under Xvfb) and keeps their
@@ -79,6 +80,13 @@ Public Module TestData
             Return log.Entries.Cast(Of EventLogEntry)().Any(Function(e) e.InstanceId = intEventId AndAlso e.Message.Contains(strMessage))
         End Using
     End Function
+
+    ''' <summary>The error is in the event log, in the file log and in a message box, under its event id.</summary>
+    Public Sub AssertLoggedThreeWays(ByVal ex As Exception, ByVal intEventId As Integer)
+        Assert.True(EventLogged(intEventId, ex.Message))
+        Assert.Contains(vbTab & "Warning" & vbTab & intEventId & vbTab & ex.Message, FileLogText())
+        Assert.Contains(MessageBoxCloser.Texts, Function(text) text.Contains(ex.Message))
+    End Sub
 
     Public Function FileLogText() As String
         Dim strPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SkLog.txt")
