@@ -15,21 +15,16 @@ End Class
 ''' second through its Jet subclass, called late-bound as a COM caller does.
 ''' </summary>
 Public Class DAOWrapperTests
-    Implements IDisposable
     Private ReadOnly _folder As String = NewFolder()
     Private ReadOnly _data As String
-    Private ReadOnly _closer As New MessageBoxCloser
 
     Public Sub New()
+        CloseMessageBoxes()
         _data = MakeDatabase(Path.Combine(_folder, "data.mdb"),
                              "CREATE TABLE T010 (a001 TEXT, l002 INTEGER, o004 DOUBLE)",
                              "CREATE INDEX Key00 ON T010 (a001, l002)",
                              "INSERT INTO T010 VALUES ('a', 1, 1.5)", "INSERT INTO T010 VALUES ('c', 3, 4.5)",
                              "INSERT INTO T010 VALUES ('b', 1, 3.5)", "INSERT INTO T010 VALUES ('a', 2, 2.5)")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _closer.Dispose()
     End Sub
 
     ''' <summary>A new wrapper with workspace 0 and the Jet file open as database 0.</summary>
@@ -186,18 +181,13 @@ End Class
 ''' <summary>ADOAccess in its default mode, on SQL Server (the stand-in) and its catalog ctsys.</summary>
 <Collection("SQL Server")>
 Public Class ADOAccessSqlServerTests
-    Implements IDisposable
-    Private ReadOnly _closer As New MessageBoxCloser
 
     Public Sub New(ByVal server As SqlServerFixture)
+        CloseMessageBoxes()
         Dim setup As New gardetor.SQLAccess
         Assert.True(setup.OpenDatabase(0, 0, Path.Combine(server.DataFolder, "ctsys.mdf"), Nothing, Nothing, "", "", "", ""))
         setup.Execute_Database(0, "DROP TABLE IF EXISTS lock; CREATE TABLE lock (a001 nvarchar(10), a002 nvarchar(10)); INSERT INTO lock VALUES ('u1', 'T010'); INSERT INTO lock VALUES ('u2', 'T020')")
         setup.Close_Database(0)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _closer.Dispose()
     End Sub
 
     <Fact>

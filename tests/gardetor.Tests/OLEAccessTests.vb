@@ -8,6 +8,7 @@ Public Class OLEAccessTests
 
     ''' <summary>Table T010 with index Key00 over (a001, l002), opened as database 0 and recordset 1 on it.</summary>
     Public Sub New()
+        CloseMessageBoxes()
         _data = MakeDatabase(Path.Combine(_folder, "data.mdb"),
                              "CREATE TABLE T010 (a001 TEXT, l002 INTEGER, d003 DATETIME, o004 DOUBLE, i005 SMALLINT)",
                              "CREATE INDEX Key00 ON T010 (a001, l002)",
@@ -126,9 +127,7 @@ Public Class OLEAccessTests
     Public Sub SeekOnAMissingTableThrowsAfterWritingTheLogs()
         Assert.True(_access.OpenRecordset(3, 0, "T404"))
         _access.Recordset_Index(3) = "Key00"
-        Using closer As New MessageBoxCloser
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() _access.Seek_Recordset(3, "=", "a"))
-            AssertLoggedThreeWays(ex, 1)
-        End Using
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() _access.Seek_Recordset(3, "=", "a"))
+        AssertLoggedThreeWays(ex, 1)
     End Sub
 End Class

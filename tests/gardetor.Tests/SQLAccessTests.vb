@@ -3,17 +3,16 @@ Imports Xunit
 
 <Collection("SQL Server")>
 Public Class SQLAccessTests
-    Implements IDisposable
     Private _access As New gardetor.SQLAccess
     Private ReadOnly _catalog As String = "c" & Guid.NewGuid().ToString("N")
     Private ReadOnly _database As String
-    Private ReadOnly _closer As New MessageBoxCloser
 
     ''' <summary>
     ''' A new catalog with table T010, made through Execute_Database as a caller would, opened as
     ''' database 0 (with the default server and login), and recordset 1 on T010 with index Key00.
     ''' </summary>
     Public Sub New(ByVal server As SqlServerFixture)
+        CloseMessageBoxes()
         _database = Path.Combine(server.DataFolder, _catalog & ".mdf")
         Assert.True(_access.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
         _access.Execute_Database(0, "CREATE TABLE T010 (L000 int, L001 int, L002 int, I000 smallint, A001 nvarchar(10), O002 float, B003 bit)")
@@ -27,10 +26,6 @@ Public Class SQLAccessTests
         Assert.True(_access.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
         Assert.True(_access.OpenRecordset(1, 0, "T010"))
         _access.Recordset_Index(1) = "Key00"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _closer.Dispose()
     End Sub
 
     Private Function Values(ByVal strField As String) As List(Of String)

@@ -6,23 +6,19 @@ Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
-''' Closes every window the library opens (its message boxes block under Xvfb) and keeps their
-''' texts (a message box keeps its message in a private field), while it is in use.
+''' Closes every window the library opens (its message boxes block under Xvfb) for the whole test
+''' run, keeping their texts (a message box keeps its message in a private field).
 ''' </summary>
 Public NotInheritable Class MessageBoxCloser
-    Implements IDisposable
-    ''' <summary>The texts of every closer, since another test's closer may close the box first.</summary>
     Public Shared ReadOnly Texts As New List(Of String)
-    Private _running As Boolean = True
-    Private ReadOnly _thread As Thread
 
     Public Sub New()
-        _thread = New Thread(AddressOf CloseForms) With {.IsBackground = True}
-        _thread.Start()
+        Dim thread As New Thread(AddressOf CloseForms) With {.IsBackground = True}
+        thread.Start()
     End Sub
 
     Private Sub CloseForms()
-        Do While _running
+        Do
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                 Try
                     form.Invoke(Sub()
@@ -37,14 +33,18 @@ Public NotInheritable Class MessageBoxCloser
             Thread.Sleep(50)
         Loop
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _running = False
-        _thread.Join()
-    End Sub
 End Class
 
 Public Module TestData
+    Private _closer As MessageBoxCloser
+
+    ''' <summary>Starts the one closer of the run, before a test's library code can show a message box.</summary>
+    Public Sub CloseMessageBoxes()
+        SyncLock MessageBoxCloser.Texts
+            If _closer Is Nothing Then _closer = New MessageBoxCloser
+        End SyncLock
+    End Sub
+
     ''' <summary>A new empty folder for one test's files.</summary>
     Public Function NewFolder() As String
         Dim strPath As String = Path.Combine(Path.GetTempPath(), "gardetor-" & Guid.NewGuid().ToString("N"))
