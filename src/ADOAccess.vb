@@ -1031,9 +1031,9 @@ Imports System.Windows.Forms
             ado_rs(intRecordset) = ado_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
             ado_recordset_name(intRecordset.ToString) = strRecordset
             ado_recordset_database(intRecordset.ToString) = intDatabase.ToString
-            ' The handle also records its database number, the OleDb
-            ' connection in that database slot, and the table name, and later Recordset_Index,
-            ' Seek_Recordset and Recordset_Field_GetValue build their SQL from these.
+            ' The handle also records its database number, the OleDb connection in that database
+            ' slot, and the table name, and later Recordset_Index, Seek_Recordset and
+            ' Recordset_Field_GetValue build their SQL from these.
             lstADO管理テーブル(intRecordset).intDatabase = intDatabase
             lstADO管理テーブル(intRecordset).connection = arrOleDbConnection(intDatabase)
 
