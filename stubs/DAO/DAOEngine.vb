@@ -114,27 +114,16 @@ Namespace Global.DAO
     ''' <summary>DAO.vb's Database: table and query definitions, and the recordsets open on it.</summary>
     Public Class DatabaseObject
         Implements Database
-        Private ReadOnly _name As String
-        Private ReadOnly _tableDefs As New TableDefs
         Private ReadOnly _queryDefs As New DaoCollection
-        Private ReadOnly _containers As New DaoCollection
-        Private ReadOnly _recordsets As New Recordsets
-
-        Friend Sub New(ByVal strName As String)
-            _name = strName
-        End Sub
 
         Public ReadOnly Property Name As String Implements Database.Name
-            Get
-                Return _name
-            End Get
-        End Property
+        Public ReadOnly Property TableDefs As New TableDefs Implements Database.TableDefs
+        Public ReadOnly Property Containers As Containers = New DaoCollection Implements Database.Containers
+        Public ReadOnly Property Recordsets As New Recordsets Implements Database.Recordsets
 
-        Public ReadOnly Property TableDefs As TableDefs Implements Database.TableDefs
-            Get
-                Return _tableDefs
-            End Get
-        End Property
+        Friend Sub New(ByVal strName As String)
+            Name = strName
+        End Sub
 
         Public ReadOnly Property QueryDefs As QueryDefs Implements Database.QueryDefs
             Get
@@ -142,20 +131,8 @@ Namespace Global.DAO
             End Get
         End Property
 
-        Public ReadOnly Property Containers As Containers Implements Database.Containers
-            Get
-                Return _containers
-            End Get
-        End Property
-
-        Public ReadOnly Property Recordsets As Recordsets Implements Database.Recordsets
-            Get
-                Return _recordsets
-            End Get
-        End Property
-
         Public Sub Close() Implements Database.Close
-            _recordsets.Items.Clear()
+            Recordsets.Items.Clear()
         End Sub
 
         ''' <summary>Holds no rows, so a statement has nothing to run on.</summary>
@@ -181,9 +158,9 @@ Namespace Global.DAO
         End Function
 
         Public Function OpenRecordset(ByVal Name As String, <Runtime.InteropServices.Optional> ByVal Type As Object, <Runtime.InteropServices.Optional> ByVal Options As Object, <Runtime.InteropServices.Optional> ByVal LockEdit As Object) As Recordset Implements Database.OpenRecordset
-            Dim td As TableDef = _tableDefs.Find(Name)
-            Dim rs As New Recordset(Name, If(IsNumeric(Type), Type, RecordsetTypeEnum.dbOpenTable), If(td Is Nothing, New DaoCollection, td.Fields), _recordsets)
-            _recordsets.Items.Add(rs)
+            Dim td As TableDef = TableDefs.Find(Name)
+            Dim rs As New Recordset(Name, If(IsNumeric(Type), Type, RecordsetTypeEnum.dbOpenTable), If(td Is Nothing, New DaoCollection, td.Fields), Recordsets)
+            Recordsets.Items.Add(rs)
             Return rs
         End Function
     End Class
