@@ -299,7 +299,8 @@ Public Class OLEAccess
         Try
 
             oleDataReader_Name(intRecordset) = strRecordset
-            oleDataReader_CommandText(intRecordset) = strRecordset
+            oleDataReader_CommandText(intRecordset) = "SELECT * FROM " + strRecordset
+            oleDataReader_Command(intRecordset) = New System.Data.OleDb.OleDbCommand
             oleDataReader_Connection(intRecordset) = intDatabase
 
             Return True

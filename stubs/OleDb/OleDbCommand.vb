@@ -1,6 +1,8 @@
 ' Stand-in for the Jet / ACE OLE DB provider: commands, parameters, readers and the data adapter,
-' handing each statement to SQLite through Mono.Data.Sqlite. "?" marks bind by position, and
-' Jet's #date# literals become quoted ISO text. Compiled into the library where the OS is not
+' handing each statement to SQLite through Mono.Data.Sqlite. "?" marks bind by position, Jet's
+' #date# literals become quoted ISO text, an index is created under its table's name as the DAO
+' stand-in keeps it, and a SELECT from one table without ORDER BY reads the table in one order
+' (SQLite may read an index instead, in another). Compiled into the library where the OS is not
 ' Windows.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
@@ -25,6 +27,8 @@ Namespace Global.System.Data.OleDb
     Public Class OleDbCommand
         Implements IDisposable
         Private Shared ReadOnly JetDate As New Regex("#([^#'\r\n]+)#")
+        Private Shared ReadOnly CreateIndex As New Regex("\bCREATE\s+(UNIQUE\s+)?INDEX\s+\[?(\w+)\]?\s+ON\s+\[?(\w+)\]?", RegexOptions.IgnoreCase)
+        Private Shared ReadOnly FromOneTable As New Regex("^(\s*SELECT\s.+?\sFROM\s+)\[?(\w+)\]?(\s+WHERE\s.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
         Public Property CommandText As String = ""
         Public Property Connection As OleDbConnection
@@ -46,7 +50,9 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
-            Return New OleDbDataReader(Prepare().ExecuteReader())
+            Using cmd As SqliteCommand = Prepare()
+                Return New OleDbDataReader(cmd.ExecuteReader())
+            End Using
         End Function
 
         ''' <summary>The first column of the first row, or Nothing when there is no row.</summary>
@@ -59,10 +65,18 @@ Namespace Global.System.Data.OleDb
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
-        Private Function Prepare() As SqliteCommand
+        Friend Function Prepare() As SqliteCommand
             If Connection Is Nothing OrElse Connection.Sqlite Is Nothing Then Throw New InvalidOperationException("The command needs an open connection.")
             If Connection.Pending IsNot Nothing AndAlso Transaction IsNot Connection.Pending Then Throw New InvalidOperationException("The connection has a pending transaction that the command does not take.")
-            Dim cmd As New SqliteCommand(JetDate.Replace(CommandText, AddressOf IsoDate), Connection.Sqlite)
+            Dim strSQL As String = CreateIndex.Replace(JetDate.Replace(CommandText, AddressOf IsoDate), "CREATE $1INDEX ""$3.$2"" ON $3")
+            Dim m As Match = FromOneTable.Match(strSQL)
+            If m.Success AndAlso Not Regex.IsMatch(strSQL, "\bORDER\s+BY\b", RegexOptions.IgnoreCase) Then
+                Using tables As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = ? COLLATE NOCASE", Connection.Sqlite)
+                    tables.Parameters.Add(New SqliteParameter With {.Value = m.Groups(2).Value})
+                    If CLng(tables.ExecuteScalar()) > 0 Then strSQL = m.Groups(1).Value & m.Groups(2).Value & " NOT INDEXED" & m.Groups(3).Value
+                End Using
+            End If
+            Dim cmd As New SqliteCommand(strSQL, Connection.Sqlite)
             For Each parameter As OleDbParameter In Parameters
                 cmd.Parameters.Add(New SqliteParameter With {.Value = If(parameter.Value, DBNull.Value)})
             Next
@@ -76,44 +90,56 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
+    ''' <summary>
+    ''' Reads all rows of the result when it opens, so that a reader left open holds no lock or
+    ''' snapshot of the file, and HasRows keeps what it was then, as an OLE DB reader's does.
+    ''' </summary>
     Public Class OleDbDataReader
         Implements IDisposable
-        Friend ReadOnly Sqlite As SqliteDataReader
+        Private ReadOnly _names As New List(Of String)
+        Private ReadOnly _rows As New List(Of Object())
+        Private _position As Integer = -1
 
         Friend Sub New(ByVal reader As SqliteDataReader)
-            Sqlite = reader
+            Using reader
+                For i As Integer = 0 To reader.FieldCount - 1
+                    _names.Add(reader.GetName(i))
+                Next
+                Do While reader.Read()
+                    Dim values(reader.FieldCount - 1) As Object
+                    reader.GetValues(values)
+                    _rows.Add(values)
+                Loop
+            End Using
         End Sub
 
         Default Public ReadOnly Property Item(ByVal name As String) As Object
             Get
-                Return Sqlite.GetValue(Sqlite.GetOrdinal(name))
+                Return Item(_names.FindIndex(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase)))
             End Get
         End Property
 
         Default Public ReadOnly Property Item(ByVal ordinal As Integer) As Object
             Get
-                Return Sqlite.GetValue(ordinal)
+                Return _rows(_position)(ordinal)
             End Get
         End Property
 
         Public ReadOnly Property HasRows As Boolean
             Get
-                Return Sqlite.HasRows
+                Return _rows.Count > 0
             End Get
         End Property
 
         Public ReadOnly Property IsClosed As Boolean
-            Get
-                Return Sqlite.IsClosed
-            End Get
-        End Property
 
         Public Function Read() As Boolean
-            Return Sqlite.Read()
+            _position += 1
+            Return _position < _rows.Count
         End Function
 
         Public Sub Close()
-            Sqlite.Close()
+            _IsClosed = True
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -138,8 +164,8 @@ Namespace Global.System.Data.OleDb
             If blnOpened Then connection.Open()
             Try
                 Dim intCount As Integer = dataTable.Rows.Count
-                Using reader As OleDbDataReader = SelectCommand.ExecuteReader()
-                    dataTable.Load(reader.Sqlite)
+                Using cmd As SqliteCommand = SelectCommand.Prepare(), reader As SqliteDataReader = cmd.ExecuteReader()
+                    dataTable.Load(reader)
                 End Using
                 Return dataTable.Rows.Count - intCount
             Finally

@@ -78,8 +78,9 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>
         ''' Tables (TABLE_NAME at 2, TABLE_TYPE at 3), Indexes (INDEX_NAME at 5, COLUMN_NAME at 17,
-        ''' TABLE_NAME restriction at 4) and Columns (TABLE_NAME restriction at 2), as OLE DB lays
-        ''' them out; a restriction that is Nothing matches all.
+        ''' TABLE_NAME restriction at 4, each index under the name it was created with on its table)
+        ''' and Columns (TABLE_NAME restriction at 2), as OLE DB lays them out; a restriction that is
+        ''' Nothing matches all.
         ''' </summary>
         Public Function GetOleDbSchemaTable(ByVal schema As Guid, ByVal restrictions As Object()) As DataTable
             Dim dt As New DataTable
@@ -97,11 +98,10 @@ Namespace Global.System.Data.OleDb
                     If Matches(restrictions, 2, strTable) AndAlso Matches(restrictions, 3, "TABLE") Then dt.Rows.Add(Nothing, Nothing, strTable, "TABLE")
                 ElseIf schema = OleDbSchemaGuid.Indexes Then
                     If Matches(restrictions, 4, strTable) Then
-                        For Each index As DataRow In Pragma("index_list", strTable).Select("", "name")
-                            Dim strIndex As String = index("name")
-                            If Not Matches(restrictions, 2, strIndex) Then Continue For
-                            For Each col As DataRow In Pragma("index_info", strIndex).Select("", "seqno")
-                                dt.Rows.Add(Nothing, Nothing, strTable, Nothing, Nothing, strIndex, False, CLng(index("unique")) = 1, False, 1, 100, 0, 0, False, True, 4, CLng(col("seqno")) + 1, col("name"))
+                        For Each index As Global.DAO.Index In Global.DAO.JetFile.ReadIndexes(Sqlite, strTable)
+                            If Not Matches(restrictions, 2, index.Name) Then Continue For
+                            For i As Integer = 0 To index.Fields.Count - 1
+                                dt.Rows.Add(Nothing, Nothing, strTable, Nothing, Nothing, index.Name, index.Primary, index.Unique, False, 1, 100, 0, 0, False, True, 4, i + 1, index.Fields(i).Name)
                             Next
                         Next
                     End If

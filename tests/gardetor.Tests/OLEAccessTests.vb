@@ -46,6 +46,20 @@ Public Class OLEAccessTests
     End Sub
 
     <Fact>
+    Public Sub EachTableReadsItsOwnIndexOfTheSameName()
+        _access.Execute_Database(0, "CREATE TABLE T060 (a001 TEXT, l002 INTEGER)")
+        _access.Execute_Database(0, "CREATE INDEX Key00 ON T060 (l002)")
+        _access.Execute_Database(0, "INSERT INTO T060 VALUES ('f', 6)")
+        _access.Execute_Database(0, "INSERT INTO T060 VALUES ('g', 7)")
+        Dim other As New gardetor.OLEAccess
+        Assert.True(other.OpenDatabase(0, 0, _data, Nothing, Nothing, "<DATA_DB_PASSWORD>", "", "", ""))
+        Assert.True(other.OpenRecordset(1, 0, "T060"))
+        other.Recordset_Index(1) = "Key00"
+        other.Seek_Recordset(1, ">", 6)
+        Assert.Equal("g", other.Recordset_Field_GetValue(1, "a001"))
+    End Sub
+
+    <Fact>
     Public Sub SeekFindsTheFirstRowInIndexOrderForEachComparison()
         _access.Seek_Recordset(1, "=", "a", 2)
         Assert.False(_access.Recordset_NoMatch(1))
@@ -59,6 +73,9 @@ Public Class OLEAccessTests
         Assert.Equal({"a", "2"}, {_access.Recordset_Field_GetValue(1, "a001"), _access.Recordset_Field_GetValue(1, "l002").ToString()})
         _access.Seek_Recordset(1, "<=", "c", 3)
         Assert.Equal(40S, _access.Recordset_Field_GetValue(1, "i005"))
+        _access.MoveNext_Recordset(1)
+        Assert.True(_access.Recordset_EOF(1))
+        Assert.False(_access.Recordset_NoMatch(1))
         _access.Seek_Recordset(1, "=", "z")
         Assert.True(_access.Recordset_NoMatch(1))
         Assert.True(_access.Recordset_EOF(1))
@@ -73,8 +90,8 @@ Public Class OLEAccessTests
 
     <Fact>
     Public Sub MovesWalkTheIndexOrderAndCountTheRows()
-        _access.MoveFirst_Recordset(1)
         Assert.Equal(4, _access.Recordset_RecordCount(1))
+        _access.MoveFirst_Recordset(1)
         Dim values As New List(Of String)
         Do Until _access.Recordset_EOF(1)
             values.Add(_access.Recordset_Field_GetValue(1, "a001") & _access.Recordset_Field_GetValue(1, "l002"))
