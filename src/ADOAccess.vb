@@ -188,6 +188,7 @@ Imports System.Windows.Forms
     Public Sub Close_Workspace(intWorkspace As Integer)
         Try
             If bln速度チェックログ書出し Then File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "Close_Workspace   " & intWorkspace & Environment.NewLine)
+            ado_ws(intWorkspace).Close()
 
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 2)
@@ -335,10 +336,10 @@ Imports System.Windows.Forms
                 ' Execute_Database and every recordset handle opened on this database number later
                 ' read this slot.
                 arrOleDbConnection(intDatabase) = objAccDBdb
+                ' The DAO database of the same file is opened through the workspace into ado_db
+                ' and registered as CreateDatabase does, for the Database_* and TableDef members.
+                ado_db(intDatabase) = ado_ws(intWorkspace).OpenDatabase(strDatabase, objOptions, objReadOnly, objConnect)
             End If
-            ' In either mode the DAO database is opened through the workspace into ado_db and
-            ' registered as CreateDatabase does, for the Database_* and TableDef members.
-            ado_db(intDatabase) = ado_ws(intWorkspace).OpenDatabase(strDatabase, objOptions, objReadOnly, objConnect)
             ado_database_workspace(intDatabase.ToString) = intWorkspace.ToString
             ado_database_name(intDatabase.ToString) = strDatabase
             OpenDatabase = True
@@ -1027,8 +1028,9 @@ Imports System.Windows.Forms
                                     Optional objLockEdit As Object = Nothing) As Boolean
         Try
 
-            ' The DAO recordset is opened and registered for the DAO members and Close_Database.
-            ado_rs(intRecordset) = ado_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
+            ' On a Jet file the DAO recordset is opened and registered for the DAO members and
+            ' Close_Database.
+            If Not _blnSQLClient_OLEDB Then ado_rs(intRecordset) = ado_db(intDatabase).OpenRecordset(strRecordset, objType, objOptions, objLockEdit)
             ado_recordset_name(intRecordset.ToString) = strRecordset
             ado_recordset_database(intRecordset.ToString) = intDatabase.ToString
             ' The handle also records its database number, the OleDb connection in that database
@@ -1046,9 +1048,10 @@ Imports System.Windows.Forms
             End If
             lstADO管理テーブル(intRecordset).テーブル名 = strRecordset
             Dim arrStrTemp() As String
-            ' arrStrTemp is never assigned, so both arrays are cleared to Nothing. Key values from
-            ' an earlier Seek do not carry over to the new table.
-            lstADO管理テーブル(intRecordset).arrIndexFieldName = arrStrTemp
+            ' arrStrTemp is never assigned, so the arrays are cleared to Nothing: the key values
+            ' always, so that those of an earlier Seek do not carry over, and the index columns
+            ' when the table changed, as the Recordset_Index setter reads them again only then.
+            If Not lstADO管理テーブル(intRecordset).前回と同じテーブル Then lstADO管理テーブル(intRecordset).arrIndexFieldName = arrStrTemp
             lstADO管理テーブル(intRecordset).arrValue = arrStrTemp
 
             If bln速度チェックログ書出し Then File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "OpenRecordset    " & lstADO管理テーブル(intRecordset).intDatabase & " " & lstADO管理テーブル(intRecordset).テーブル名 & "" & Environment.NewLine)
@@ -1131,6 +1134,7 @@ Imports System.Windows.Forms
                     lstADO管理テーブル(intRecordset).インデックスキー名 = value
                     lstADO管理テーブル(intRecordset).arrIndexFieldName = strIndexFieldName
                 End If
+                ado_rs(intRecordset).Index = value
 
             Catch ex As Exception
                 ' Errors here are shown but neither logged nor rethrown, so the caller cannot tell
@@ -1399,6 +1403,7 @@ Imports System.Windows.Forms
     Public Function Recordset_Field_SetValue(intRecordset As Integer, ByVal strField As String, ByRef objValue As Object) As Boolean
         Try
             If bln速度チェックログ書出し Then File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "Recordset_Field_SetValue" & strField & " " & objValue & Environment.NewLine)
+            ado_rs(intRecordset).Fields(strField).Value = objValue
             Recordset_Field_SetValue = True
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 212)
@@ -1451,15 +1456,17 @@ Imports System.Windows.Forms
                         strIndexValue(intCnt) = objKey5
                     Case 5
                         strIndexValue(intCnt) = objKey6
-                    ' Only objKey1 to objKey6 are used and objKey7 onward are ignored. On an index
-                    ' with more than six columns the array stops at six entries, so the query
-                    ' skips the remaining columns.
+                    ' Only objKey1 to objKey6 are used for the query, and objKey7 onward reach only
+                    ' the DAO recordset's Seek. On an index with more than six columns the array
+                    ' stops at six entries, so the query skips the remaining columns.
                     Case Else
                         Exit For
                 End Select
                 intCnt += 1
             Next
             lstADO管理テーブル(intRecordset).arrValue = strIndexValue
+            ' The DAO recordset seeks the same keys, so that its members and writes act on that row.
+            ado_rs(intRecordset).Seek(strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
 
         Catch ex As Exception
             MessageBox.Show(ex.StackTrace.ToString)
@@ -1485,7 +1492,7 @@ Imports System.Windows.Forms
     'Recordset の最後のレコードを見つけ、ポインタをそこへ移動します。 
     Public Sub MoveLast_Recordset(intRecordset As Integer)
         Try
-
+            ado_rs(intRecordset).MoveLast()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 233)
             Throw
@@ -1527,7 +1534,7 @@ Imports System.Windows.Forms
     'Recordset オブジェクトに新しいレコードを作成します。---FYI　新しいレコードのUpdateは不要
     Public Sub AddNew_Recordset(intRecordset As Integer)
         Try
-
+            ado_rs(intRecordset).AddNew()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 251)
             Throw
@@ -1555,7 +1562,7 @@ Imports System.Windows.Forms
     'Recordset オブジェクトの中にあるレコードを更新します。
     Public Sub Update_Recordset(intRecordset As Integer, Optional intUpdateType As Integer = 1, Optional blnForce As Boolean = False)
         Try
-
+            ado_rs(intRecordset).Update(intUpdateType, blnForce)
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 253)
             Throw
@@ -1565,7 +1572,7 @@ Imports System.Windows.Forms
     '[非]レコードセット削除
     Public Sub Delete_Recordset(intRecordset As Integer)
         Try
-
+            ado_rs(intRecordset).Delete()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 254)
             Throw

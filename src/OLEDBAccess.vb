@@ -111,6 +111,7 @@ Public Class OLEDBAccess
     Public Sub Close_Workspace(ByVal intWorkspace As Integer)
         Try
             If bln速度チェックログ書出し Then System.IO.File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "Close_Workspace   " & intWorkspace & Environment.NewLine)
+            ado_ws(intWorkspace).Close()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 2)
             Throw
@@ -807,6 +808,7 @@ Public Class OLEDBAccess
                 ' If no row has this INDEX_NAME, the list becomes Nothing. After that,
                 ' Recordset_Field_GetValue throws until a valid index is assigned.
                 lstADO管理テーブル(intRecordset).arrIndexFieldName = strIndexFieldname
+                ado_rs(intRecordset).Index = Value
             Catch ex As Exception
                 MessageBox.Show(ex.StackTrace.ToString)
             End Try
@@ -851,6 +853,7 @@ Public Class OLEDBAccess
             Return ado_rs(intRecordset).Bookmark
         End Get
         Set(ByVal Value As Array)
+            ado_rs(intRecordset).Bookmark = Value
         End Set
     End Property
 
@@ -994,6 +997,7 @@ Public Class OLEDBAccess
     Public Function Recordset_Field_SetValue(ByVal intRecordset As Integer, ByVal strField As String, ByRef objValue As Object) As Boolean
         Try
             If bln速度チェックログ書出し Then System.IO.File.AppendAllText("gi.dll.log", Now.ToString("yyyy/MM/dd HH:mm:ss:") & Now.Millisecond & "Recordset_Field_SetValue" & strField & " " & objValue & Environment.NewLine)
+            ado_rs(intRecordset).Fields(strField).Value = objValue
             Return True
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 212)
@@ -1010,8 +1014,8 @@ Public Class OLEDBAccess
             lstADO管理テーブル(intRecordset).演算子 = strComparison
             Dim i As Integer = 0
             ' Pairs each index field with the key argument in the same position. Only objKey1 to
-            ' objKey6 are ever stored; the loop stops at the seventh field, so objKey7 to objKey13
-            ' have no effect.
+            ' objKey6 are stored for the query; the loop stops at the seventh field, so objKey7 to
+            ' objKey13 reach only the DAO recordset's Seek below.
             For Each fld As String In lstADO管理テーブル(intRecordset).arrIndexFieldName
                 If String.IsNullOrEmpty(fld) Then
                     Exit For
@@ -1041,6 +1045,8 @@ Public Class OLEDBAccess
             ' If the first index field name is empty, arrValue stays Nothing here.
             ' Recordset_Field_GetValue then applies no filter.
             lstADO管理テーブル(intRecordset).arrValue = arrValue
+            ' The DAO recordset seeks the same keys, so that its members and writes act on that row.
+            ado_rs(intRecordset).Seek(strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
         Catch ex As Exception
             MessageBox.Show(ex.StackTrace.ToString)
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 221)
@@ -1101,6 +1107,7 @@ Public Class OLEDBAccess
 
     Public Sub AddNew_Recordset(ByVal intRecordset As Integer)
         Try
+            ado_rs(intRecordset).AddNew()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 251)
             Throw
@@ -1124,6 +1131,7 @@ Public Class OLEDBAccess
 
     Public Sub Update_Recordset(ByVal intRecordset As Integer, Optional ByVal intUpdateType As Integer = 1, Optional ByVal blnForce As Boolean = False)
         Try
+            ado_rs(intRecordset).Update(intUpdateType, blnForce)
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 253)
             Throw
@@ -1132,6 +1140,7 @@ Public Class OLEDBAccess
 
     Public Sub Delete_Recordset(ByVal intRecordset As Integer)
         Try
+            ado_rs(intRecordset).Delete()
         Catch ex As Exception
             myEventlog.WriteEntry(ex.Message, EventLogEntryType.Error, 254)
             Throw
