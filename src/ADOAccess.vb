@@ -1244,6 +1244,7 @@ Imports System.Windows.Forms
 
     'デットロックを避けるが上手な条件指定方法
     Public Function Recordset_Field_GetValue_WHERE(intRecordset As Integer, strField1 As String, strValue1 As String, strField2 As String, strValue2 As String, strField3 As String, strValue3 As String, strField4 As String, strValue4 As String) As Boolean
+        Dim sqlReader As System.Data.SqlClient.SqlDataReader
         Try
             Dim strScript1 As String = "SELECT " & strField1
             Dim strScript2 As String = " FROM " & lstADO管理テーブル(intRecordset).テーブル名
@@ -1286,7 +1287,6 @@ Imports System.Windows.Forms
             ' filtered in code rather than by the server.
             commandSQL.CommandText = "SELECT * FROM lock"
 
-            Dim sqlReader As System.Data.SqlClient.SqlDataReader
             Dim i As Integer = 0
             Do
                 If sqlReader Is Nothing Then
@@ -1335,6 +1335,8 @@ Imports System.Windows.Forms
             Recordset_Field_GetValue_WHERE = blnReturn
 
         Catch ex As Exception
+            ' The shared command takes no other reader while this one is open.
+            If sqlReader IsNot Nothing Then sqlReader.Close()
             MessageBox.Show(ex.Message.ToString)
             Return False
         End Try

@@ -191,7 +191,7 @@ Public Class SQLAccess : Inherits AccessManager
                                             Optional objType As Object = Nothing, Optional objOptions As Object = Nothing, Optional objLockEdit As Object = Nothing) As Boolean
         Try
             sqlDataReader_Name(intRecordset) = strRecordset
-            sqlDataReader_CommandText(intRecordset) = strRecordset
+            sqlDataReader_CommandText(intRecordset) = "SELECT * FROM " & strRecordset
             sqlDataReader_Connection(intRecordset) = intDatabase
             Return True
         Catch ex As Exception
@@ -429,7 +429,7 @@ Public Class SQLAccess : Inherits AccessManager
                                             ByVal I000 As Integer,
                                             ByVal A001 As String
                                             ) As Boolean
-        If L000 = 前回Seek情報.objKey1 AndAlso L001 = 前回Seek情報.objKey2 AndAlso L002 = 前回Seek情報.objKey3 Then
+        If 前回Seek情報.objKey1 IsNot Nothing AndAlso L000 = 前回Seek情報.objKey1 AndAlso L001 = 前回Seek情報.objKey2 AndAlso L002 = 前回Seek情報.objKey3 Then
             If Not 前回Seek情報.hasRows Then
                 sqlDataReader_EOFBOF(intRecordset) = True
                 Return False
@@ -465,14 +465,16 @@ Public Class SQLAccess : Inherits AccessManager
                                      ) As Boolean
         Dim blnFound As Boolean
         If Not sqlDataReader(intRecordset).IsClosed Then
-            If sqlDataReader(intRecordset).HasRows Then
-                For Each proxy In sqlDataReader(intRecordset)
+            If sqlDataReader(intRecordset).HasRows AndAlso Not sqlDataReader_EOFBOF(intRecordset) Then
+                ' The row that the Seek read is compared first, then the rows after it.
+                Dim proxy = sqlDataReader(intRecordset)
+                Do
                     If proxy("L000") = L000 AndAlso proxy("L001") = L001 AndAlso proxy("L002") = L002 AndAlso
                         proxy("I000") = I000 AndAlso proxy("A001") = A001 Then
                         blnFound = True
                         Return blnFound
                     End If
-                Next
+                Loop While proxy.Read()
             Else
             End If
         End If

@@ -2,6 +2,8 @@
 ' (Mono.Data.Sqlite), one database file per catalog in the data folder. It translates only what
 ' the library sends: WITH (NOLOCK), sys.objects, sys.columns of object_id('T'), the IndexColumns
 ' and Columns procedures of GetSchema, and CREATE PROCEDURE, kept and run with its @parameters.
+' An index name is unique per table, as on SQL Server: SQLite keeps it as "table.index". A bit
+' column holds 0 or 1: what a write puts there ('True', 'False', any number) is made so.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text.RegularExpressions
@@ -29,6 +31,8 @@ Friend Class Engine
     Private Shared ReadOnly SysColumns As New Regex("\bsys\.columns\b.*object_id\s*\(\s*'([^']+)'\s*\)", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
     Private Shared ReadOnly CreateProcedure As New Regex("^\s*CREATE\s+PROC(?:EDURE)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?(.*?)\bAS\b(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
     Private Shared ReadOnly TypeName As New Regex("^\s*(\w*)\s*(?:\(\s*(\w+)\s*(?:,\s*(\d+))?\s*\))?")
+    Private Shared ReadOnly CreateIndex As New Regex("\bCREATE\s+(UNIQUE\s+)?(?:(?:NON)?CLUSTERED\s+)?INDEX\s+\[?(\w+)\]?\s+ON\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?", RegexOptions.IgnoreCase)
+    Private Shared ReadOnly WrittenTable As New Regex("^\s*(?:INSERT\s+INTO|UPDATE)\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?", RegexOptions.IgnoreCase)
     Private ReadOnly _dataFolder As String
     Private _catalog As String
     Private _sqlite As SqliteConnection
@@ -67,7 +71,8 @@ Friend Class Engine
         Else
             For Each strStatement As String In Statements(SysObjects.Replace(NoLock.Replace(strBatch, ""), "(SELECT name, 'U' AS type FROM sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite%' AND name <> '" & Procedures & "')"))
                 If Regex.IsMatch(strStatement, "^\s*SET\s", RegexOptions.IgnoreCase) Then Continue For
-                results.Add(Execute(strStatement, values))
+                results.Add(Execute(CreateIndex.Replace(strStatement, "CREATE $1INDEX ""$3.$2"" ON $3"), values))
+                If WrittenTable.IsMatch(strStatement) Then StoreBits(WrittenTable.Match(strStatement).Groups(1).Value)
             Next
         End If
         Return results
@@ -82,6 +87,15 @@ Friend Class Engine
         If body Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & strName & "'.")
         Return ExecuteBatch(body, values)
     End Function
+
+    ''' <summary>Makes each value of the table's bit columns 0 or 1: 'False' and 0 are 0, anything else not null is 1.</summary>
+    Private Sub StoreBits(ByVal strTable As String)
+        For Each col As Object() In Pragma("table_info", strTable)
+            If TypeName.Match(CStr(col(2)).ToLowerInvariant()).Groups(1).Value <> "bit" Then Continue For
+            Dim strColumn As String = """" & CStr(col(1)) & """"
+            Execute("UPDATE """ & strTable & """ SET " & strColumn & " = CASE WHEN lower(" & strColumn & ") = 'false' OR " & strColumn & " = 0 THEN 0 ELSE 1 END WHERE " & strColumn & " NOT IN (0, 1)", Nothing)
+        Next
+    End Sub
 
     ''' <summary>Runs one statement with the values its @names use.</summary>
     Private Function Execute(ByVal strStatement As String, ByVal values As Dictionary(Of String, Object)) As Object
@@ -210,9 +224,10 @@ Friend Class Engine
         result.AddColumn("index_name", GetType(String))
         For Each strTable As String In TableNames().Where(Function(t) Matches(values, "@Table", t))
             For Each index As Object() In Pragma("index_list", strTable).OrderBy(Function(r) CStr(r(1)))
-                Dim strIndex As String = index(1)
+                Dim strIndex As String = CStr(index(1))
+                If strIndex.StartsWith(strTable & ".", StringComparison.OrdinalIgnoreCase) Then strIndex = strIndex.Substring(strTable.Length + 1)
                 If Not Matches(values, "@ConstraintName", strIndex) Then Continue For
-                For Each col As Object() In Pragma("index_info", strIndex).OrderBy(Function(r) CLng(r(0)))
+                For Each col As Object() In Pragma("index_info", CStr(index(1))).OrderBy(Function(r) CLng(r(0)))
                     If Matches(values, "@Column", col(2)) Then result.Rows.Add({_catalog, "dbo", strIndex, _catalog, "dbo", strTable, col(2), CInt(col(0)) + 1, CByte(36), strIndex})
                 Next
             Next

@@ -269,5 +269,7 @@ Public Class ADOAccessSqlServerTests
         Assert.True(access.OpenRecordset(1, 0, "lock"))
         Assert.True(access.Recordset_Field_GetValue_WHERE(1, "a001", "u2", "a002", "T020", "", "", "", ""))
         Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a001", "u2", "a002", "T010", "", "", "", ""))
+        Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a404", "u2", "", "", "", "", "", ""))
+        Assert.True(access.Recordset_Field_GetValue_WHERE(1, "a001", "u1", "", "", "", "", "", ""))
     End Sub
 End Class

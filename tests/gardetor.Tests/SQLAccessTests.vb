@@ -15,7 +15,7 @@ Public Class SQLAccessTests
         CloseMessageBoxes()
         _database = Path.Combine(server.DataFolder, _catalog & ".mdf")
         Assert.True(_access.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
-        _access.Execute_Database(0, "CREATE TABLE T010 (L000 int, L001 int, L002 int, I000 smallint, A001 nvarchar(10), O002 float, B003 bit)")
+        _access.Execute_Database(0, "CREATE TABLE T010 (L000 int, L001 int, L002 int, I000 smallint, A001 nvarchar(10), O002 float, B003 smallint)")
         _access.Execute_Database(0, "CREATE UNIQUE INDEX aaaaaT010_PK ON T010 (L000, L001, L002, I000)")
         _access.Execute_Database(0, "CREATE INDEX Key01 ON T010 (B003)")
         _access.Execute_Database(0, "INSERT INTO T010 VALUES (1, 1, 1, 1, 'a', 1.5, -1); INSERT INTO T010 VALUES (1, 1, 1, 2, 'b', 2.5, 0); " &
@@ -94,6 +94,17 @@ Public Class SQLAccessTests
     End Sub
 
     <Fact>
+    Public Sub EachTableReadsItsOwnIndexOfTheSameName()
+        _access.Execute_Database(0, "CREATE TABLE T020 (L000 int, A001 nvarchar(10)); CREATE INDEX Key01 ON T020 (A001); INSERT INTO T020 VALUES (7, 'x')")
+        Dim other As New gardetor.SQLAccess
+        Assert.True(other.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
+        Assert.True(other.OpenRecordset(1, 0, "T020"))
+        other.Recordset_Index(1) = "Key01"
+        other.Seek_Recordset(1, "=", "x")
+        Assert.Equal(7, other.Recordset_Field_GetValue(1, "L000"))
+    End Sub
+
+    <Fact>
     Public Sub QueryRecordsetAnswersForTheTablesFields()
         Assert.True(_access.OpenRecordset(5, 0, "Q010"))
         _access.Seek_Recordset_SQL(5, "SELECT A001 AS T010_A001 FROM T010 WHERE L000 = 2")
@@ -104,6 +115,8 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub SeekDataReaderRemembersAKeyWithoutRows()
+        _access.Execute_Database(0, "INSERT INTO T010 VALUES (0, 0, 0, 1, 'z', 0.5, 0)")
+        Assert.True(_access.Seek_DataReader(1, "=", 0, 0, 0, 0, 1, "z"))
         Assert.True(_access.Seek_DataReader(1, "=", 0, 1, 1, 1, 2, "b"))
         Assert.Equal("b", _access.Recordset_Field_GetValue(1, "A001"))
         Assert.False(_access.Seek_DataReader(1, "=", 0, 9, 9, 9, 1, ""))
@@ -114,6 +127,10 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub SeekDataReader2AndRowMatchFindTheRowsOfTheKeys()
+        _access.Seek_Recordset(1, "=", 1, 1)
+        Assert.True(_access.Seek_DataReader2(1, "=", 1, 1, 1, 1, "a"))
+        Assert.True(_access.Seek_DataReader(1, "=", 0, 1, 1, 1, 2, "b"))
+        Assert.True(_access.Seek_DataReader2(1, "=", 1, 1, 1, 2, "b"))
         _access.Seek_Recordset(1, "=", 1, 1)
         Assert.True(_access.Seek_DataReader2(1, "=", 1, 1, 2, 1, "c"))
         _access.Seek_Recordset(1, "=", 1, 1)
@@ -151,8 +168,8 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub MovesWalkTheIndexOrderAndCountTheRows()
-        _access.MoveFirst_Recordset(1)
         Assert.Equal(5, _access.Recordset_RecordCount(1))
+        _access.MoveFirst_Recordset(1)
         Assert.Equal({"a", "b", "c", "d", "e"}, Values("A001"))
         _access.MoveLast_Recordset(1)
         Assert.Equal("e", _access.Recordset_Field_GetValue(1, "A001"))
@@ -164,8 +181,9 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub AddNewEditAndDeleteWriteTheRows()
+        _access.Execute_Database(0, "ALTER TABLE T010 ADD B004 bit")
         _access.AddNew_Recordset(1)
-        For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}}
+        For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}, New With {.Name = "B004", .Value = CObj(True)}}
             _access.Recordset_Field_SetValue(1, field.Name, field.Value)
         Next
         Assert.Equal("f", _access.Recordset_Field_GetValue(1, "A001"))
@@ -180,6 +198,9 @@ Public Class SQLAccessTests
         _access.Update_Recordset(1)
         _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
         Assert.Equal("g", _access.Recordset_Field_GetValue(1, "A001"))
+        Assert.Equal(True, _access.Recordset_Field_GetValue(1, "B004"))
+        _access.Seek_Recordset_SQL(2, "SELECT * FROM T010 WHERE B004 = -1")
+        Assert.True(_access.Recordset_EOF(2))
 
         _access.Delete_Recordset(1)
         _access.Fill_DataTable(1, "=", 2)
