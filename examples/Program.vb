@@ -1,6 +1,6 @@
 ' A caller of the library, on data it makes: a Jet catalog and database read through DataAccess
 ' and OLEAccess, a SQL Server catalog through SQLAccess (the server that README starts), and a
-' table definition through OLEDBAccess on the DAO engine.
+' table made through OLEDBAccess on the DAO engine.
 Imports System.IO
 
 ''' <summary>Reads the first row of a filled table, as ConvertSQL's callers do.</summary>
@@ -87,7 +87,7 @@ Module Program
         Console.WriteLine("SQLAccess seek 2: A001 = " & sql.Recordset_Field_GetValue(1, "A001").ToString())
         sql.Close_Database(0)
 
-        ' OLEDBAccess: a table definition in the DAO engine.
+        ' OLEDBAccess: a table made in a new file through the DAO engine.
         Dim definitions As Object = New OLEDBAccess
         definitions.CreateWorkspace(0, "example", "admin", "")
         definitions.CreateDatabase(2, 0, Path.Combine(strFolder, "definitions.mdb"), ";LANGID=0x0411")
