@@ -124,8 +124,7 @@ Namespace Global.DAO
             Items.Clear()
             For Each row As DataRow In Rows(_database.Connection, "SELECT name FROM sqlite_master WHERE type = 'table' AND name NOT LIKE 'sqlite%' ORDER BY name").Rows
                 Dim td As New TableDef With {.Name = row("name")}
-                For Each col As DataRow In Rows(_database.Connection, "PRAGMA table_info(" & Quote(td.Name) & ")").Rows
-                    Dim fld As Field = Field.FromColumn(col("name"), col("type"), CLng(col("notnull")) = 1, col("dflt_value"))
+                For Each fld As Field In Field.ReadColumns(_database.Connection, td.Name)
                     fld.TableDef = td
                     td.Fields.Items.Add(fld)
                 Next
@@ -327,15 +326,19 @@ Namespace Global.DAO
             Return fld
         End Function
 
-        ''' <summary>A column of the file: its type from the declared type, the size of a text from its length.</summary>
-        Friend Shared Function FromColumn(ByVal strName As String, ByVal strDeclared As String, ByVal blnNotNull As Boolean, ByVal objDefault As Object) As Field
-            Dim m As Match = Regex.Match(strDeclared, "^\s*(\w*)\s*(?:\(\s*(\d+))?")
-            Dim shtType As Short = Array.IndexOf(TypeNames, m.Groups(1).Value.ToUpperInvariant())
-            If shtType < 1 AndAlso Not OtherTypeNames.TryGetValue(m.Groups(1).Value, shtType) Then shtType = 10
-            Dim fld As Field = Create(strName, shtType, If(m.Groups(2).Success AndAlso TypeSizes(shtType) = 255, m.Groups(2).Value, Nothing))
-            fld.Required = blnNotNull
-            fld.DefaultValue = If(IsDBNull(objDefault), "", objDefault)
-            Return fld
+        ''' <summary>The columns of a table or view in the file: each type from the declared type, the size of a text from its length.</summary>
+        Friend Shared Function ReadColumns(ByVal cn As Mono.Data.Sqlite.SqliteConnection, ByVal strTable As String) As List(Of Field)
+            Dim columns As New List(Of Field)
+            For Each col As DataRow In Rows(cn, "PRAGMA table_info(" & Quote(strTable) & ")").Rows
+                Dim m As Match = Regex.Match(CStr(col("type")), "^\s*(\w*)\s*(?:\(\s*(\d+))?")
+                Dim shtType As Short = Array.IndexOf(TypeNames, m.Groups(1).Value.ToUpperInvariant())
+                If shtType < 1 AndAlso Not OtherTypeNames.TryGetValue(m.Groups(1).Value, shtType) Then shtType = 10
+                Dim fld As Field = Create(col("name"), shtType, If(m.Groups(2).Success AndAlso TypeSizes(shtType) = 255, m.Groups(2).Value, Nothing))
+                fld.Required = CLng(col("notnull")) = 1
+                fld.DefaultValue = If(IsDBNull(col("dflt_value")), "", col("dflt_value"))
+                columns.Add(fld)
+            Next
+            Return columns
         End Function
 
         Public Function CreateProperty(Optional ByVal Name As Object = Nothing, Optional ByVal Type As Object = Nothing, Optional ByVal Value As Object = Nothing, Optional ByVal DDL As Object = Nothing) As [Property]

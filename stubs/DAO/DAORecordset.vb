@@ -31,9 +31,7 @@ Namespace Global.DAO
             Dim strSQL As String = strName
             If strKind IsNot Nothing Then
                 strSQL = "SELECT * FROM " & Quote(strName)
-                For Each col As DataRow In Rows(db.Connection, "PRAGMA table_info(" & Quote(strName) & ")").Rows
-                    Fields.Items.Add(Field.FromColumn(col("name"), col("type"), CLng(col("notnull")) = 1, col("dflt_value")))
-                Next
+                Fields.Items.AddRange(Field.ReadColumns(db.Connection, strName))
             End If
             If strKind = "table" Then
                 _table = strName

@@ -136,11 +136,7 @@ Namespace Global.System.Data.OleDb
 
         Private Function Query(ByVal strSQL As String) As DataTable
             If Sqlite Is Nothing Then Throw New InvalidOperationException("The connection is not open.")
-            Dim dt As New DataTable
-            Using cmd As New SqliteCommand(strSQL, Sqlite), reader As SqliteDataReader = cmd.ExecuteReader()
-                dt.Load(reader)
-            End Using
-            Return dt
+            Return Global.DAO.JetFile.Rows(Sqlite, strSQL)
         End Function
 
         Private Shared Sub AddColumns(ByVal dt As DataTable, ByVal ParamArray names As String())
