@@ -2,8 +2,9 @@
 ' handing each statement to SQLite through Mono.Data.Sqlite. "?" marks bind by position, Jet's
 ' #date# literals become quoted ISO text, an index is created under its table's name as the DAO
 ' stand-in keeps it, and a SELECT from one table without ORDER BY reads the table in one order
-' (SQLite may read an index instead, in another). Compiled into the library where the OS is not
-' Windows.
+' whatever columns it selects (SQLite may read an index instead, in another): that of the index
+' its WHERE compares, as Jet's, else the order written. Compiled into the library where the OS is
+' not Windows.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -73,7 +74,7 @@ Namespace Global.System.Data.OleDb
             If m.Success AndAlso Not Regex.IsMatch(strSQL, "\bORDER\s+BY\b", RegexOptions.IgnoreCase) Then
                 Using tables As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = ? COLLATE NOCASE", Connection.Sqlite)
                     tables.Parameters.Add(New SqliteParameter With {.Value = m.Groups(2).Value})
-                    If CLng(tables.ExecuteScalar()) > 0 Then strSQL = m.Groups(1).Value & m.Groups(2).Value & " NOT INDEXED" & m.Groups(3).Value
+                    If CLng(tables.ExecuteScalar()) > 0 Then strSQL = m.Groups(1).Value & m.Groups(2).Value & " NOT INDEXED" & m.Groups(3).Value & IndexOrder(m.Groups(2).Value, m.Groups(3).Value)
                 End Using
             End If
             Dim cmd As New SqliteCommand(strSQL, Connection.Sqlite)
@@ -81,6 +82,26 @@ Namespace Global.System.Data.OleDb
                 cmd.Parameters.Add(New SqliteParameter With {.Value = If(parameter.Value, DBNull.Value)})
             Next
             Return cmd
+        End Function
+
+        ''' <summary>
+        ''' " ORDER BY" the columns of the index whose leading columns the WHERE compares most (the first
+        ''' by name among equals), as Jet reads a restricted table through it; "" where none starts
+        ''' with a compared column, and the rows come in the order written.
+        ''' </summary>
+        Private Function IndexOrder(ByVal strTable As String, ByVal strWhere As String) As String
+            Dim compared As New HashSet(Of String)(Regex.Matches(strWhere, "(\w+)\s*[<>=]").Cast(Of Match)().Select(Function(c) c.Groups(1).Value), StringComparer.OrdinalIgnoreCase)
+            Dim strOrder As String = ""
+            Dim intBest As Integer = 0
+            For Each index As Global.DAO.Index In Global.DAO.JetFile.ReadIndexes(Connection.Sqlite, strTable).OrderBy(Function(i) i.Name, StringComparer.OrdinalIgnoreCase)
+                Dim columns As String() = index.Fields.Items.Select(Function(fld) CStr(fld.Name)).ToArray()
+                Dim intLeading As Integer = columns.TakeWhile(AddressOf compared.Contains).Count()
+                If intLeading > intBest Then
+                    intBest = intLeading
+                    strOrder = " ORDER BY " & String.Join(", ", columns.Select(AddressOf Global.DAO.JetFile.Quote)) & ", rowid"
+                End If
+            Next
+            Return strOrder
         End Function
 
         Private Shared Function IsoDate(ByVal m As Match) As String

@@ -93,7 +93,7 @@ Public Class DAOWrapperTests
         Assert.False(access.Recordset_NoMatch(1))
         Assert.Equal(1.5, access.Recordset_Field_GetValue(1, "o003"))
         access.Seek_Recordset(1, ">=", "b", 1)
-        Assert.Equal({"c", "1", "3.5"}, {"a001", "l002", "o003"}.Select(Function(f) CStr(access.Recordset_Field_GetValue(1, f))))
+        Assert.Equal({"b", "1", "2.5"}, {"a001", "l002", "o003"}.Select(Function(f) CStr(access.Recordset_Field_GetValue(1, f))))
         access.Seek_Recordset(1, "=", "z", 9)
         Assert.True(access.Recordset_NoMatch(1))
         Assert.Null(access.Recordset_Field_GetValue(1, "o003"))

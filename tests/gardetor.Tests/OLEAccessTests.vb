@@ -60,6 +60,30 @@ Public Class OLEAccessTests
     End Sub
 
     <Fact>
+    Public Sub SeekReadsItsRowsInTheOrderOfTheIndexItsWhereCompares()
+        For Each strSQL As String In {"CREATE TABLE T020 (a001 TEXT, l002 INTEGER, o003 DOUBLE)", "CREATE INDEX Key00 ON T020 (a001, l002)",
+                                      "CREATE INDEX Key01 ON T020 (l002)", "CREATE INDEX Key02 ON T020 (a001, l002, o003)",
+                                      "INSERT INTO T020 VALUES ('c', 3, 1)", "INSERT INTO T020 VALUES ('a', 2, 2)",
+                                      "INSERT INTO T020 VALUES ('b', 1, 3)", "INSERT INTO T020 VALUES ('a', 1, 4)"}
+            _access.Execute_Database(0, strSQL)
+        Next
+        Dim other As New gardetor.OLEAccess
+        Assert.True(other.OpenDatabase(0, 0, _data, Nothing, Nothing, "<DATA_DB_PASSWORD>", "", "", ""))
+        Assert.True(other.OpenRecordset(1, 0, "T020"))
+        other.Recordset_Index(1) = "Key00"
+        other.Seek_Recordset(1, "=", "a")
+        Dim values As New List(Of String)
+        Do Until other.Recordset_EOF(1)
+            values.Add(other.Recordset_Field_GetValue(1, "a001") & other.Recordset_Field_GetValue(1, "l002"))
+            other.MoveNext_Recordset(1)
+        Loop
+        Assert.Equal({"a1", "a2"}, values)
+        other.Recordset_Index(1) = "Key01"
+        other.Seek_Recordset(1, "=", 2)
+        Assert.Equal("a", other.Recordset_Field_GetValue(1, "a001"))
+    End Sub
+
+    <Fact>
     Public Sub SeekFindsTheFirstRowInIndexOrderForEachComparison()
         _access.Seek_Recordset(1, "=", "a", 2)
         Assert.False(_access.Recordset_NoMatch(1))
