@@ -210,14 +210,35 @@ Namespace Global.DAO
         Public Overrides Sub Delete(ByVal Name As String)
             Dim item As Object = GetItem(Name)
             Dim db As DatabaseObject = _tableDef.Database
+            Dim index As Index = TryCast(item, Index)
             If db IsNot Nothing Then
-                If TypeOf item Is Index Then
-                    Run(db.Connection, "DROP INDEX " & Quote(DirectCast(item, Index).StoredName))
+                If index IsNot Nothing AndAlso index.Primary AndAlso (index.StoredName Is Nothing OrElse index.StoredName.StartsWith("sqlite_autoindex_")) Then
+                    DropPrimaryKey(db.Connection)
+                ElseIf index IsNot Nothing Then
+                    Run(db.Connection, "DROP INDEX " & Quote(index.StoredName))
                 Else
                     Run(db.Connection, "ALTER TABLE " & Quote(_tableDef.Name) & " DROP COLUMN " & Quote(item.Name))
                 End If
             End If
             Items.Remove(item)
+        End Sub
+
+        ''' <summary>
+        ''' SQLite cannot drop a PRIMARY KEY constraint: the table is made again without it under a
+        ''' new name, takes the rows, and takes the old one's name and its other indexes.
+        ''' </summary>
+        Private Sub DropPrimaryKey(ByVal cn As Mono.Data.Sqlite.SqliteConnection)
+            Dim strNew As String = Quote(_tableDef.Name & ".new")
+            Dim strSQL As String = CStr(Rows(cn, "SELECT sql FROM sqlite_master WHERE type = 'table' AND name = ? COLLATE NOCASE", _tableDef.Name).Rows(0)(0))
+            strSQL = Regex.Replace(strSQL, ",\s*(CONSTRAINT\s+(""[^""]*""|\S+)\s+)?PRIMARY\s+KEY\s*\([^)]*\)", "", RegexOptions.IgnoreCase)
+            Run(cn, Regex.Replace(strSQL, "^CREATE\s+TABLE\s+(""[^""]*""|\[[^\]]*\]|[^\s(]+)", "CREATE TABLE " & strNew, RegexOptions.IgnoreCase))
+            Run(cn, "INSERT INTO " & strNew & " SELECT * FROM " & Quote(_tableDef.Name))
+            Dim indexes As DataTable = Rows(cn, "SELECT sql FROM sqlite_master WHERE type = 'index' AND tbl_name = ? COLLATE NOCASE AND sql IS NOT NULL", _tableDef.Name)
+            Run(cn, "DROP TABLE " & Quote(_tableDef.Name))
+            Run(cn, "ALTER TABLE " & strNew & " RENAME TO " & Quote(_tableDef.Name))
+            For Each row As DataRow In indexes.Rows
+                Run(cn, row("sql"))
+            Next
         End Sub
     End Class
 

@@ -218,6 +218,47 @@ Public Class DAOWrapperTests
     End Sub
 
     <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
+    Public Sub DeletingThePrimaryKeyFreesItsColumnsAndKeepsTheRows(ByVal wrapper As Type)
+        Dim access As Object = Opened(wrapper)
+        Dim strDef5 As String = Path.Combine(_folder, "def5.mdb")
+        Assert.True(access.CreateDatabase(5, 0, strDef5, ";LANGID=0x0411"))
+        Assert.True(access.CreateTableDef(5, "T500"))
+        Assert.True(access.CreateField("a001", 10, 20))
+        access.Append_Fields()
+        Assert.True(access.CreateField("l002", 4))
+        access.Append_Fields()
+        Assert.True(access.CreateIndex("Key00"))
+        For Each strField As String In {"a001", "l002"}
+            Assert.True(access.CreateIndexField(strField))
+            access.Append_IndexFields()
+        Next
+        access.Indexes_Primary = True
+        access.Indexes_Unique = True
+        access.Append_Indexes()
+        Assert.True(access.CreateIndex("Key01"))
+        Assert.True(access.CreateIndexField("l002"))
+        access.Append_IndexFields()
+        access.Append_Indexes()
+        access.Append_TableDefs(5)
+        MakeDatabase(strDef5, "INSERT INTO T500 VALUES ('x', 1)", "CREATE TABLE T501 (a001 TEXT, CONSTRAINT Key00 PRIMARY KEY (a001))")
+
+        access.Delete_Indexes(5, "T500", "Key00")
+        access.Refresh_TableDefs(5)
+        Assert.Equal({"Key01"}, DirectCast(access.TableDefs_Indexes(5, "T500"), IEnumerable).Cast(Of Object)().Select(Function(i) CStr(i.Name)))
+        access.Delete_Indexes(5, "T500", "Key01")
+        access.Delete_Fields(5, "T500", "l002")
+        For Each blnRefresh As Boolean In {False, True}
+            If blnRefresh Then access.Refresh_TableDefs(5)
+            Assert.Equal({"a001"}, DirectCast(access.TableDefs_Fields(5, "T500"), IEnumerable).Cast(Of Object)().Select(Function(f) CStr(f.Name)))
+            Assert.Equal(0S, access.TableDefs_Indexes(5, "T500").Count)
+        Next
+        Assert.Equal("x", QueryScalar(strDef5, "SELECT a001 FROM T500"))
+        access.Delete_Indexes(5, "T501", "Key00")
+        access.Refresh_TableDefs(5)
+        Assert.Equal(0S, access.TableDefs_Indexes(5, "T501").Count)
+    End Sub
+
+    <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
     Public Sub RecordsetMembersComeFromTheDAORecordset(ByVal wrapper As Type)
         Dim access As Object = OnT010(wrapper)
         Assert.Equal(4, access.Recordset_RecordCount(1))
