@@ -225,7 +225,8 @@ Namespace Global.DAO
 
         ''' <summary>
         ''' SQLite cannot drop a PRIMARY KEY constraint: the table is made again without it under a
-        ''' new name, takes the rows, and takes the old one's name and its other indexes.
+        ''' new name, takes the rows, and takes the old one's name (leaving the queries on it as they
+        ''' are) and its other indexes.
         ''' </summary>
         Private Sub DropPrimaryKey(ByVal cn As Mono.Data.Sqlite.SqliteConnection)
             Dim strNew As String = Quote(_tableDef.Name & ".new")
@@ -235,7 +236,7 @@ Namespace Global.DAO
             Run(cn, "INSERT INTO " & strNew & " SELECT * FROM " & Quote(_tableDef.Name))
             Dim indexes As DataTable = Rows(cn, "SELECT sql FROM sqlite_master WHERE type = 'index' AND tbl_name = ? COLLATE NOCASE AND sql IS NOT NULL", _tableDef.Name)
             Run(cn, "DROP TABLE " & Quote(_tableDef.Name))
-            Run(cn, "ALTER TABLE " & strNew & " RENAME TO " & Quote(_tableDef.Name))
+            Run(cn, "PRAGMA legacy_alter_table = ON; ALTER TABLE " & strNew & " RENAME TO " & Quote(_tableDef.Name) & "; PRAGMA legacy_alter_table = OFF")
             For Each row As DataRow In indexes.Rows
                 Run(cn, row("sql"))
             Next

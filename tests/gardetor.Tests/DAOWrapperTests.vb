@@ -240,7 +240,7 @@ Public Class DAOWrapperTests
         access.Append_IndexFields()
         access.Append_Indexes()
         access.Append_TableDefs(5)
-        MakeDatabase(strDef5, "INSERT INTO T500 VALUES ('x', 1)", "CREATE TABLE T501 (a001 TEXT, CONSTRAINT Key00 PRIMARY KEY (a001))")
+        MakeDatabase(strDef5, "INSERT INTO T500 VALUES ('x', 1)", "CREATE VIEW Q500 AS SELECT a001 FROM T500", "CREATE TABLE T501 (a001 TEXT, CONSTRAINT Key00 PRIMARY KEY (a001))")
 
         access.Delete_Indexes(5, "T500", "Key00")
         access.Refresh_TableDefs(5)
@@ -252,7 +252,7 @@ Public Class DAOWrapperTests
             Assert.Equal({"a001"}, DirectCast(access.TableDefs_Fields(5, "T500"), IEnumerable).Cast(Of Object)().Select(Function(f) CStr(f.Name)))
             Assert.Equal(0S, access.TableDefs_Indexes(5, "T500").Count)
         Next
-        Assert.Equal("x", QueryScalar(strDef5, "SELECT a001 FROM T500"))
+        Assert.Equal("x", QueryScalar(strDef5, "SELECT a001 FROM Q500"))
         access.Delete_Indexes(5, "T501", "Key00")
         access.Refresh_TableDefs(5)
         Assert.Equal(0S, access.TableDefs_Indexes(5, "T501").Count)
