@@ -94,11 +94,10 @@ Namespace Global.System.Data.OleDb
             Dim strOrder As String = ""
             Dim intBest As Integer = 0
             For Each index As Global.DAO.Index In Global.DAO.JetFile.ReadIndexes(Connection.Sqlite, strTable).OrderBy(Function(i) i.Name, StringComparer.OrdinalIgnoreCase)
-                Dim columns As String() = index.Fields.Items.Select(Function(fld) CStr(fld.Name)).ToArray()
-                Dim intLeading As Integer = columns.TakeWhile(AddressOf compared.Contains).Count()
+                Dim intLeading As Integer = index.Fields.Items.TakeWhile(Function(fld) compared.Contains(fld.Name)).Count()
                 If intLeading > intBest Then
                     intBest = intLeading
-                    strOrder = " ORDER BY " & String.Join(", ", columns.Select(AddressOf Global.DAO.JetFile.Quote)) & ", rowid"
+                    strOrder = " ORDER BY " & index.ColumnList & ", rowid"
                 End If
             Next
             Return strOrder

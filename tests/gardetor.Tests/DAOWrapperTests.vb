@@ -44,6 +44,19 @@ Public Class DAOWrapperTests
         Return access
     End Function
 
+    ''' <summary>Database 5 made at def5.mdb, with table T500 begun in it: a001 (Text 20, zero length allowed) and l002 (Long) appended.</summary>
+    Private Function BeganT500(ByVal access As Object) As String
+        Dim strDef5 As String = Path.Combine(_folder, "def5.mdb")
+        Assert.True(access.CreateDatabase(5, 0, strDef5, ";LANGID=0x0411"))
+        Assert.True(access.CreateTableDef(5, "T500"))
+        Assert.True(access.CreateField("a001", 10, 20))
+        access.Fields_AllowZeroLength = True
+        access.Append_Fields()
+        Assert.True(access.CreateField("l002", 4))
+        access.Append_Fields()
+        Return strDef5
+    End Function
+
     <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
     Public Sub WorkspaceKeepsItsNameDatabasesAndTransactions(ByVal wrapper As Type)
         Dim access As Object = Opened(wrapper)
@@ -160,15 +173,8 @@ Public Class DAOWrapperTests
     <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
     Public Sub DefinitionsAreMadeInTheFile(ByVal wrapper As Type)
         Dim access As Object = Opened(wrapper)
-        Dim strDef5 As String = Path.Combine(_folder, "def5.mdb")
-        Assert.True(access.CreateDatabase(5, 0, strDef5, ";LANGID=0x0411"))
+        Dim strDef5 As String = BeganT500(access)
         Assert.True(access.CreateDatabase(6, 0, Path.Combine(_folder, "def6.mdb"), ";LANGID=0x0411"))
-        Assert.True(access.CreateTableDef(5, "T500"))
-        Assert.True(access.CreateField("a001", 10, 20))
-        access.Fields_AllowZeroLength = True
-        access.Append_Fields()
-        Assert.True(access.CreateField("l002", 4))
-        access.Append_Fields()
         Assert.True(access.CreateIndex("Key00"))
         Assert.True(access.CreateIndexField("a001"))
         access.Append_IndexFields()
@@ -220,13 +226,7 @@ Public Class DAOWrapperTests
     <Theory, InlineData(GetType(gardetor.OLEDBAccess)), InlineData(GetType(JetADOAccess))>
     Public Sub DeletingThePrimaryKeyFreesItsColumnsAndKeepsTheRows(ByVal wrapper As Type)
         Dim access As Object = Opened(wrapper)
-        Dim strDef5 As String = Path.Combine(_folder, "def5.mdb")
-        Assert.True(access.CreateDatabase(5, 0, strDef5, ";LANGID=0x0411"))
-        Assert.True(access.CreateTableDef(5, "T500"))
-        Assert.True(access.CreateField("a001", 10, 20))
-        access.Append_Fields()
-        Assert.True(access.CreateField("l002", 4))
-        access.Append_Fields()
+        Dim strDef5 As String = BeganT500(access)
         Assert.True(access.CreateIndex("Key00"))
         For Each strField As String In {"a001", "l002"}
             Assert.True(access.CreateIndexField(strField))

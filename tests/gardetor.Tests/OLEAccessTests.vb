@@ -21,6 +21,28 @@ Public Class OLEAccessTests
         _access.Recordset_Index(1) = "Key00"
     End Sub
 
+    ''' <summary>Runs the statements on database 0, then opens the table as recordset 1 of a new OLEAccess (which reads the new indexes), on index Key00.</summary>
+    Private Function ReopenedOn(ByVal strTable As String, ByVal ParamArray statements As String()) As gardetor.OLEAccess
+        For Each strSQL As String In statements
+            _access.Execute_Database(0, strSQL)
+        Next
+        Dim other As New gardetor.OLEAccess
+        Assert.True(other.OpenDatabase(0, 0, _data, Nothing, Nothing, "<DATA_DB_PASSWORD>", "", "", ""))
+        Assert.True(other.OpenRecordset(1, 0, strTable))
+        other.Recordset_Index(1) = "Key00"
+        Return other
+    End Function
+
+    ''' <summary>a001 and l002 of each row from the current one to EOF.</summary>
+    Private Shared Function RowsToEOF(ByVal access As gardetor.OLEAccess) As List(Of String)
+        Dim values As New List(Of String)
+        Do Until access.Recordset_EOF(1)
+            values.Add(access.Recordset_Field_GetValue(1, "a001") & access.Recordset_Field_GetValue(1, "l002"))
+            access.MoveNext_Recordset(1)
+        Loop
+        Return values
+    End Function
+
     <Fact>
     Public Sub OpenDatabaseNamesTheDatabaseAndCloses()
         Assert.Equal(_data, _access.Database_Name(0))
@@ -47,37 +69,20 @@ Public Class OLEAccessTests
 
     <Fact>
     Public Sub EachTableReadsItsOwnIndexOfTheSameName()
-        _access.Execute_Database(0, "CREATE TABLE T060 (a001 TEXT, l002 INTEGER)")
-        _access.Execute_Database(0, "CREATE INDEX Key00 ON T060 (l002)")
-        _access.Execute_Database(0, "INSERT INTO T060 VALUES ('f', 6)")
-        _access.Execute_Database(0, "INSERT INTO T060 VALUES ('g', 7)")
-        Dim other As New gardetor.OLEAccess
-        Assert.True(other.OpenDatabase(0, 0, _data, Nothing, Nothing, "<DATA_DB_PASSWORD>", "", "", ""))
-        Assert.True(other.OpenRecordset(1, 0, "T060"))
-        other.Recordset_Index(1) = "Key00"
+        Dim other As gardetor.OLEAccess = ReopenedOn("T060", "CREATE TABLE T060 (a001 TEXT, l002 INTEGER)", "CREATE INDEX Key00 ON T060 (l002)",
+                                                     "INSERT INTO T060 VALUES ('f', 6)", "INSERT INTO T060 VALUES ('g', 7)")
         other.Seek_Recordset(1, ">", 6)
         Assert.Equal("g", other.Recordset_Field_GetValue(1, "a001"))
     End Sub
 
     <Fact>
     Public Sub SeekReadsItsRowsInTheOrderOfTheIndexItsWhereCompares()
-        For Each strSQL As String In {"CREATE TABLE T020 (a001 TEXT, l002 INTEGER, o003 DOUBLE)", "CREATE INDEX Key00 ON T020 (a001, l002)",
-                                      "CREATE INDEX Key01 ON T020 (l002)", "CREATE INDEX Key02 ON T020 (a001, l002, o003)",
-                                      "INSERT INTO T020 VALUES ('c', 3, 1)", "INSERT INTO T020 VALUES ('a', 2, 2)",
-                                      "INSERT INTO T020 VALUES ('b', 1, 3)", "INSERT INTO T020 VALUES ('a', 1, 4)"}
-            _access.Execute_Database(0, strSQL)
-        Next
-        Dim other As New gardetor.OLEAccess
-        Assert.True(other.OpenDatabase(0, 0, _data, Nothing, Nothing, "<DATA_DB_PASSWORD>", "", "", ""))
-        Assert.True(other.OpenRecordset(1, 0, "T020"))
-        other.Recordset_Index(1) = "Key00"
+        Dim other As gardetor.OLEAccess = ReopenedOn("T020", "CREATE TABLE T020 (a001 TEXT, l002 INTEGER, o003 DOUBLE)", "CREATE INDEX Key00 ON T020 (a001, l002)",
+                                                     "CREATE INDEX Key01 ON T020 (l002)", "CREATE INDEX Key02 ON T020 (a001, l002, o003)",
+                                                     "INSERT INTO T020 VALUES ('c', 3, 1)", "INSERT INTO T020 VALUES ('a', 2, 2)",
+                                                     "INSERT INTO T020 VALUES ('b', 1, 3)", "INSERT INTO T020 VALUES ('a', 1, 4)")
         other.Seek_Recordset(1, "=", "a")
-        Dim values As New List(Of String)
-        Do Until other.Recordset_EOF(1)
-            values.Add(other.Recordset_Field_GetValue(1, "a001") & other.Recordset_Field_GetValue(1, "l002"))
-            other.MoveNext_Recordset(1)
-        Loop
-        Assert.Equal({"a1", "a2"}, values)
+        Assert.Equal({"a1", "a2"}, RowsToEOF(other))
         other.Recordset_Index(1) = "Key01"
         other.Seek_Recordset(1, "=", 2)
         Assert.Equal("a", other.Recordset_Field_GetValue(1, "a001"))
@@ -116,12 +121,7 @@ Public Class OLEAccessTests
     Public Sub MovesWalkTheIndexOrderAndCountTheRows()
         Assert.Equal(4, _access.Recordset_RecordCount(1))
         _access.MoveFirst_Recordset(1)
-        Dim values As New List(Of String)
-        Do Until _access.Recordset_EOF(1)
-            values.Add(_access.Recordset_Field_GetValue(1, "a001") & _access.Recordset_Field_GetValue(1, "l002"))
-            _access.MoveNext_Recordset(1)
-        Loop
-        Assert.Equal({"a1", "a2", "b1", "c3"}, values)
+        Assert.Equal({"a1", "a2", "b1", "c3"}, RowsToEOF(_access))
         _access.MoveLast_Recordset(1)
         Assert.Equal("c", _access.Recordset_Field_GetValue(1, "a001"))
         _access.MovePrevious_Recordset(1)
