@@ -355,7 +355,8 @@ Imports System.Windows.Forms
     Public Sub Close_Database(intDatabase As Integer)
         Try
             ''ADOデータベースクローズ
-            Dim blnClosed As Boolean = False
+            ' On SQL Server no DAO database or recordset was opened, so the scan is skipped.
+            Dim blnClosed As Boolean = _blnSQLClient_OLEDB
             Dim db_lngMax_rsclose As Integer
             ' The scan repeats after any recordset is closed and ends only when a full pass closes
             ' none. Recordsets not registered in ado_recordset_name are left for Close to handle.
@@ -377,10 +378,13 @@ Imports System.Windows.Forms
                     Next
                 Next
             End While
-            ado_db(intDatabase).Close()
+            If Not _blnSQLClient_OLEDB Then ado_db(intDatabase).Close()
             ' ReleaseObject also sets the slot to Nothing, so the handle raises
             ' NullReferenceException until a database is created there again.
             ReleaseObject(ado_db(intDatabase), False)
+            ' The OleDb connection of the handle is closed with it; CreateDatabase and SQL Server
+            ' open none.
+            If arrOleDbConnection(intDatabase) IsNot Nothing Then arrOleDbConnection(intDatabase).Close()
 
             ''ADOデータベース名称
             ado_database_workspace.Remove(intDatabase.ToString)
@@ -1002,7 +1006,12 @@ Imports System.Windows.Forms
     '"仮　Recordset オブジェクトを戻り値として返し、その QueryDef オブジェクトの SQL ソースを実行します。
     Public ReadOnly Property QueryDefs_RecordCount(intDatabase As Integer, strQuery As String) As Integer
         Get
-            QueryDefs_RecordCount = ado_db(intDatabase).QueryDefs(strQuery).OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot).RecordCount
+            ' A snapshot counts only the rows reached, so it is moved to its last row first, and
+            ' closed after the count.
+            Dim objRecordset As DAO.Recordset = ado_db(intDatabase).QueryDefs(strQuery).OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot)
+            If Not objRecordset.EOF Then objRecordset.MoveLast()
+            QueryDefs_RecordCount = objRecordset.RecordCount
+            objRecordset.Close()
         End Get
     End Property
 
@@ -1068,7 +1077,7 @@ Imports System.Windows.Forms
     Public Sub Close_Recordset(intRecordset As Integer)
         Try
             'ADO面終了処理
-            ado_rs(intRecordset).Close()
+            If Not _blnSQLClient_OLEDB Then ado_rs(intRecordset).Close()
 
             ReleaseObject(ado_rs(intRecordset), False)
 
@@ -1389,9 +1398,14 @@ Imports System.Windows.Forms
 
             Dim sqlReader = objCmd.ExecuteReader()
 
-            While sqlReader.Read()
-                Return sqlReader.Item(strField)
-            End While
+            Try
+                While sqlReader.Read()
+                    Return sqlReader.Item(strField)
+                End While
+            Finally
+                sqlReader.Close()
+                objCmd.Dispose()
+            End Try
             Return Nothing
 
         Catch ex As Exception

@@ -244,6 +244,8 @@ Public Class OLEDBAccess
             ' released first.
             ado_db(intDatabase).Close()
             ReleaseObject(ado_db(intDatabase))
+            ' A database made by CreateDatabase has no OLE DB connection.
+            If arrOleDbConnection(intDatabase) IsNot Nothing Then arrOleDbConnection(intDatabase).Close()
             ado_database_workspace.Remove(intDatabase.ToString)
             ado_database_name.Remove(intDatabase.ToString)
         Catch ex As Exception
@@ -720,9 +722,12 @@ Public Class OLEDBAccess
 
     Public ReadOnly Property QueryDefs_RecordCount(ByVal intDatabase As Integer, ByVal strQuery As String) As Integer
         Get
-            ' A snapshot's RecordCount counts only rows reached so far, and this one is never
-            ' moved. The value is not the full row count.
-            Return ado_db(intDatabase).QueryDefs.Item(strQuery).OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot, Reflection.Missing.Value).RecordCount
+            ' A snapshot's RecordCount counts only rows reached so far, so it is moved to its last
+            ' row first, and closed after the count.
+            Dim objRecordset As DAO.Recordset = ado_db(intDatabase).QueryDefs.Item(strQuery).OpenRecordset(DAO.RecordsetTypeEnum.dbOpenSnapshot, Reflection.Missing.Value)
+            If Not objRecordset.EOF Then objRecordset.MoveLast()
+            QueryDefs_RecordCount = objRecordset.RecordCount
+            objRecordset.Close()
         End Get
     End Property
 
@@ -923,9 +928,14 @@ Public Class OLEDBAccess
             ' Reports only whether at least one row matches. Errors are shown and swallowed, so an
             ' error also returns False.
             Dim ado_datareader = objCommand.ExecuteReader()
-            Do While ado_datareader.Read()
-                Return True
-            Loop
+            Try
+                Do While ado_datareader.Read()
+                    Return True
+                Loop
+            Finally
+                ado_datareader.Close()
+                objCommand.Dispose()
+            End Try
         Catch ex As Exception
             MessageBox.Show(ex.StackTrace.ToString)
         End Try
@@ -981,9 +991,14 @@ Public Class OLEDBAccess
 
             ado_datareader = objCommand.ExecuteReader()
             ' Only the first row returned is used; the loop body returns straight away.
-            Do While ado_datareader.Read()
-                Return ado_datareader.Item(strField)
-            Loop
+            Try
+                Do While ado_datareader.Read()
+                    Return ado_datareader.Item(strField)
+                Loop
+            Finally
+                ado_datareader.Close()
+                objCommand.Dispose()
+            End Try
             ' No matching row gives Nothing rather than an error.
             Return Nothing
 

@@ -91,6 +91,8 @@ Public Class DAOWrapperTests
         Assert.True(access.OpenDatabase(2, 0, _data))
         Assert.True(access.OpenRecordset(3, 2, "T010"))
         access.Close_Database(2)
+        Assert.ThrowsAny(Of Exception)(Sub() access.Execute_Database(2, "DELETE FROM T010"))
+        Assert.Equal(5L, QueryScalar(_data, "SELECT COUNT(*) FROM T010"))
         Assert.Equal(1S, access.Workspace_Databases(0).Count)
         Dim recordsets As Object = access.Database_Recordsets(0)
         Assert.Equal(2S, recordsets.Count)
@@ -219,6 +221,9 @@ Public Class DAOWrapperTests
 
         Assert.True(access.CreateQueryDef(6, "Q600", "SELECT a001 FROM T600"))
         Assert.Equal(0, access.QueryDefs_RecordCount(6, "Q600"))
+        Assert.True(access.CreateQueryDef(0, "Q010", "SELECT a001 FROM T010"))
+        Assert.Equal(4, access.QueryDefs_RecordCount(0, "Q010"))
+        Assert.Equal(0S, access.Database_Recordsets(0).Count)
         access.Delete_QueryDef(6, "Q600")
         Assert.Equal(0S, access.Database_QueryDefs(6).Count)
     End Sub
@@ -312,5 +317,7 @@ Public Class ADOAccessSqlServerTests
         Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a001", "u2", "a002", "T010", "", "", "", ""))
         Assert.False(access.Recordset_Field_GetValue_WHERE(1, "a404", "u2", "", "", "", "", "", ""))
         Assert.True(access.Recordset_Field_GetValue_WHERE(1, "a001", "u1", "", "", "", "", "", ""))
+        access.Close_Recordset(1)
+        access.Close_Database(0)
     End Sub
 End Class
