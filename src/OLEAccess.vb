@@ -1143,6 +1143,7 @@ Public Class OLEAccess
                 Do While oleDtr.Read
                     intCount += 1
                 Loop
+                oleDtr.Close()
 
                 Return intCount
 
@@ -1481,13 +1482,13 @@ Public Class OLEAccess
                                 If String.IsNullOrEmpty(strInsert_Value) Then
                                     Select Case strSeekField.Substring(0, 1).ToLower
                                         Case "a", "e", "m"
-                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", """")
+                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", "''")
                                             strInsert_Value = "'" + strField_SetValue + "'"
                                         Case "d"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
                                             Dim dtmDate As DateTime
                                             If DateTime.TryParse(strField_SetValue, dtmDate) Then
-                                                strInsert_Value = "#" + strField_SetValue + "#"
+                                                strInsert_Value = "#" + dtmDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + "#"
                                             End If
                                         Case "i"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
@@ -1532,13 +1533,13 @@ Public Class OLEAccess
                                 Else
                                     Select Case strSeekField.Substring(0, 1).ToLower
                                         Case "a", "e", "m"
-                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", """")
+                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", "''")
                                             strInsert_Value += ", '" + strField_SetValue + "'"
                                         Case "d"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
                                             Dim dtmDate As DateTime
                                             If DateTime.TryParse(strField_SetValue, dtmDate) Then
-                                                strInsert_Value += ", #" + strField_SetValue + "#"
+                                                strInsert_Value += ", #" + dtmDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + "#"
                                             End If
                                         Case "i"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
@@ -1595,13 +1596,13 @@ Public Class OLEAccess
                                 If String.IsNullOrEmpty(strUpdate_Set) Then
                                     Select Case strSeekField.Substring(0, 1).ToLower
                                         Case "a", "e", "m"
-                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", """")
+                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", "''")
                                             strUpdate_Set = strSeekField + " = '" + strField_SetValue + "'"
                                         Case "d"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
                                             Dim dtmDate As DateTime
                                             If DateTime.TryParse(strField_SetValue, dtmDate) Then
-                                                strUpdate_Set = strSeekField + " = #" + strField_SetValue + "#"
+                                                strUpdate_Set = strSeekField + " = #" + dtmDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + "#"
                                             End If
                                         Case "i"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
@@ -1646,13 +1647,13 @@ Public Class OLEAccess
                                 Else
                                     Select Case strSeekField.Substring(0, 1).ToLower
                                         Case "a", "e", "m"
-                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", """")
+                                            Dim strField_SetValue As String = Replace(Field_SetValue.Item(strUpdate).ToString, "'", "''")
                                             strUpdate_Set += ", " + strSeekField + " = '" + strField_SetValue + "'"
                                         Case "d"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString
                                             Dim dtmDate As DateTime
                                             If DateTime.TryParse(strField_SetValue, dtmDate) Then
-                                                strUpdate_Set += ", " + strSeekField + " = #" + strField_SetValue + "#"
+                                                strUpdate_Set += ", " + strSeekField + " = #" + dtmDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) + "#"
                                             End If
                                         Case "i"
                                             Dim strField_SetValue As String = Field_SetValue.Item(strUpdate).ToString

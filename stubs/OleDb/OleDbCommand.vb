@@ -1,10 +1,10 @@
 ' Stand-in for the Jet / ACE OLE DB provider: commands, parameters, readers and the data adapter,
 ' handing each statement to SQLite through Mono.Data.Sqlite. "?" marks bind by position, Jet's
-' #date# literals become quoted ISO text, an index is created under its table's name as the DAO
-' stand-in keeps it, and a SELECT from one table without ORDER BY reads the table in one order
-' whatever columns it selects (SQLite may read an index instead, in another): that of the index
-' its WHERE compares, as Jet's, else the order written. Compiled into the library where the OS is
-' not Windows.
+' #date# literals, read as Jet reads them (month first, whatever the culture), become quoted ISO
+' text, an index is created under its table's name as the DAO stand-in keeps it, and a SELECT
+' from one table without ORDER BY reads the table in one order whatever columns it selects
+' (SQLite may read an index instead, in another): that of the index its WHERE compares, as Jet's,
+' else the order written. Compiled into the library where the OS is not Windows.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
@@ -105,7 +105,7 @@ Namespace Global.System.Data.OleDb
 
         Private Shared Function IsoDate(ByVal m As Match) As String
             Dim dtmDate As DateTime
-            If Not DateTime.TryParse(m.Groups(1).Value, dtmDate) Then Return m.Value
+            If Not DateTime.TryParse(m.Groups(1).Value, CultureInfo.InvariantCulture, DateTimeStyles.None, dtmDate) Then Return m.Value
             Return "'" & dtmDate.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
         End Function
     End Class
