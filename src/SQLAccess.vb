@@ -1158,6 +1158,7 @@ Public Class SQLAccess : Inherits AccessManager
                 While Recordset.Read()
                     intCount += 1
                 End While
+                Recordset.Close()
                 Return intCount
             Catch ex As Exception
                 _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
@@ -1562,11 +1563,11 @@ Public Class SQLAccess : Inherits AccessManager
                                         If String.IsNullOrEmpty(strV) Then
                                             Select Case FieldName.Substring(0, 1).ToLower
                                                 Case "a", "e", "m"   ''   文字列
-                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", """")
+                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", "''")
                                                     strV = "'" & s1 & "'"
                                                 Case "d"   ''   日付
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Date
-                                                    If Date.TryParse(s1, s2) Then strV = "'" & s1 & "'"
+                                                    If Date.TryParse(s1, s2) Then strV = "'" & s2.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                                 Case "i"   ''   整数
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Int16
                                                     If Int16.TryParse(s1, s2) Then strV = s1
@@ -1591,11 +1592,11 @@ Public Class SQLAccess : Inherits AccessManager
                                         Else
                                             Select Case FieldName.Substring(0, 1).ToLower
                                                 Case "a", "e", "m"   ''   文字列
-                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", """")
+                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", "''")
                                                     strV &= ", " & "'" & s1 & "'"
                                                 Case "d"   ''   日付
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Date
-                                                    If Date.TryParse(s1, s2) Then strV &= ", " & "'" & s1 & "'"
+                                                    If Date.TryParse(s1, s2) Then strV &= ", " & "'" & s2.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                                 Case "i"   ''   整数
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Int16
                                                     If Int16.TryParse(s1, s2) Then strV &= ", " & s1
@@ -1633,11 +1634,11 @@ Public Class SQLAccess : Inherits AccessManager
                                         If String.IsNullOrEmpty(strS) Then
                                             Select Case FieldName.Substring(0, 1).ToLower
                                                 Case "a", "e", "m"   ''   文字列
-                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", """")
+                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", "''")
                                                     strS = FieldName & " = " & "'" & s1 & "'"
                                                 Case "d"   ''   日付
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Date
-                                                    If Date.TryParse(s1, s2) Then strS = FieldName & " = " & "'" & s1 & "'"
+                                                    If Date.TryParse(s1, s2) Then strS = FieldName & " = " & "'" & s2.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                                 Case "i"   ''   整数
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Int16
                                                     If Int16.TryParse(s1, s2) Then strS = FieldName & " = " & s1
@@ -1662,11 +1663,11 @@ Public Class SQLAccess : Inherits AccessManager
                                         Else
                                             Select Case FieldName.Substring(0, 1).ToLower
                                                 Case "a", "e", "m"   ''   文字列
-                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", """")
+                                                    Dim s1 As String = Replace(kvp.Value.ToString, "'", "''")
                                                     strS &= ", " & FieldName & " = " & "'" & s1 & "'"
                                                 Case "d"   ''   日付
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Date
-                                                    If Date.TryParse(s1, s2) Then strS &= ", " & FieldName & " = " & "'" & s1 & "'"
+                                                    If Date.TryParse(s1, s2) Then strS &= ", " & FieldName & " = " & "'" & s2.ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                                 Case "i"   ''   整数
                                                     Dim s1 As String = kvp.Value.ToString, s2 As Int16
                                                     If Int16.TryParse(s1, s2) Then strS &= ", " & FieldName & " = " & s1

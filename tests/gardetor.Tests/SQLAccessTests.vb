@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports Xunit
 
@@ -182,23 +183,32 @@ Public Class SQLAccessTests
     <Fact>
     Public Sub AddNewEditAndDeleteWriteTheRows()
         _access.Execute_Database(0, "ALTER TABLE T010 ADD B004 bit")
-        _access.AddNew_Recordset(1)
-        For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}, New With {.Name = "B004", .Value = CObj(True)}}
-            _access.Recordset_Field_SetValue(1, field.Name, field.Value)
-        Next
-        Assert.Equal("f", _access.Recordset_Field_GetValue(1, "A001"))
-        Assert.Equal(0, _access.Recordset_Field_GetValue(1, "O002"))
-        _access.Update_Recordset(1)
-        Assert.Equal(6, _access.Table_RecordCount(0, "T010"))
+        _access.Execute_Database(0, "ALTER TABLE T010 ADD D005 datetime")
+        Dim culture As CultureInfo = CultureInfo.CurrentCulture
+        ' Day-first dates, which a server of the default language reads month first.
+        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+        Try
+            _access.AddNew_Recordset(1)
+            For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}, New With {.Name = "B004", .Value = CObj(True)}, New With {.Name = "D005", .Value = CObj(#3/1/2026#)}}
+                _access.Recordset_Field_SetValue(1, field.Name, field.Value)
+            Next
+            Assert.Equal("f", _access.Recordset_Field_GetValue(1, "A001"))
+            Assert.Equal(0, _access.Recordset_Field_GetValue(1, "O002"))
+            _access.Update_Recordset(1)
+            Assert.Equal(6, _access.Table_RecordCount(0, "T010"))
 
-        _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
-        _access.Edit_Recordset(1)
-        _access.Recordset_Field_SetValue(1, "A001", "g")
-        Assert.Equal("g", _access.Recordset_Field_GetValue(1, "A001"))
-        _access.Update_Recordset(1)
-        _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
-        Assert.Equal("g", _access.Recordset_Field_GetValue(1, "A001"))
-        Assert.Equal(True, _access.Recordset_Field_GetValue(1, "B004"))
+            _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
+            _access.Edit_Recordset(1)
+            _access.Recordset_Field_SetValue(1, "A001", "g'")
+            Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
+            _access.Update_Recordset(1)
+            _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
+            Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
+            Assert.Equal(True, _access.Recordset_Field_GetValue(1, "B004"))
+            Assert.Equal(#3/1/2026#, _access.Recordset_Field_GetValue(1, "D005"))
+        Finally
+            CultureInfo.CurrentCulture = culture
+        End Try
         _access.Seek_Recordset_SQL(2, "SELECT * FROM T010 WHERE B004 = -1")
         Assert.True(_access.Recordset_EOF(2))
 
