@@ -792,7 +792,7 @@ Public Class SQLAccess : Inherits AccessManager
             Case "a", "e", "m"   ''   文字列
                 Return Index_Field_Name(strKey & intKey.ToString()) & " " & strConjunction & " '" & Replace(objKey.ToString, "'", "''") & "'"
             Case "d"   ''   日付
-                Return Index_Field_Name(strKey & intKey.ToString()) & " " & strConjunction & " '" & Replace(objKey.ToString, "'", "''") & "'"
+                Return Index_Field_Name(strKey & intKey.ToString()) & " " & strConjunction & " '" & CDate(objKey).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
             Case Else    ''   その他（選択科目はこれにあたる）
                 Return Index_Field_Name(strKey & intKey.ToString()) & " " & strConjunction & " " & ToSqlLiteral(objKey)
         End Select
@@ -1315,7 +1315,7 @@ Public Class SQLAccess : Inherits AccessManager
                         Case "a", "e", "m"   ''   文字列
                             str1 = str0 & " = '" & Replace(str2, "'", "''") & "'"
                         Case "d"   ''   日付
-                            str1 = str0 & " = '" & Replace(str2, "'", "''") & "'"
+                            str1 = str0 & " = '" & CDate(str2).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                         Case Else    ''   その他（選択科目はこれにあたる）
                             str1 = str0 & " = " & ToSqlLiteral(str2)
                     End Select
@@ -1331,7 +1331,7 @@ Public Class SQLAccess : Inherits AccessManager
                             Case "a", "e", "m"   ''   文字列
                                 str1 &= " AND " & str0 & " = '" & Replace(str2, "'", "''") & "'"
                             Case "d"   ''   日付
-                                str1 &= " AND " & str0 & " = '" & Replace(str2, "'", "''") & "'"
+                                str1 &= " AND " & str0 & " = '" & CDate(str2).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                             Case Else    ''   その他（選択科目はこれにあたる）
                                 str1 &= " AND " & str0 & " = " & ToSqlLiteral(str2)
                         End Select
@@ -1719,7 +1719,7 @@ Public Class SQLAccess : Inherits AccessManager
                                 Case "a", "e", "m"   ''   文字列
                                     str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
                                 Case "d"   ''   日付
-                                    str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
+                                    str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                 Case Else    ''   その他（選択科目はこれにあたる）
                                     str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())))
                             End Select
@@ -1729,7 +1729,7 @@ Public Class SQLAccess : Inherits AccessManager
                                     Case "a", "e", "m"   ''   文字列
                                         str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
                                     Case "d"   ''   日付
-                                        str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
+                                        str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                     Case Else    ''   その他（選択科目はこれにあたる）
                                         str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())))
                                 End Select

@@ -220,6 +220,33 @@ Public Class SQLAccessTests
     End Sub
 
     <Fact>
+    Public Sub ADateKeyIsSoughtEditedAndDeletedWithDayFirstDates()
+        _access.Execute_Database(0, "CREATE TABLE T020 (D000 datetime, A001 nvarchar(10)); CREATE UNIQUE INDEX aaaaaT020_PK ON T020 (D000)")
+        Dim access As New gardetor.SQLAccess
+        Assert.True(access.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
+        Assert.True(access.OpenRecordset(1, 0, "T020"))
+        access.Recordset_Index(1) = "Key00"
+        Dim culture As CultureInfo = CultureInfo.CurrentCulture
+        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+        Try
+            access.AddNew_Recordset(1)
+            access.Recordset_Field_SetValue(1, "D000", #3/1/2026#)
+            access.Recordset_Field_SetValue(1, "A001", "h")
+            access.Update_Recordset(1)
+            access.Seek_Recordset(1, "=", #3/1/2026#)
+            access.Edit_Recordset(1)
+            access.Recordset_Field_SetValue(1, "A001", "i")
+            access.Update_Recordset(1)
+            access.Seek_Recordset(1, "=", #3/1/2026#)
+            Assert.Equal("i", access.Recordset_Field_GetValue(1, "A001"))
+            access.Delete_Recordset(1)
+            Assert.Equal(0, access.Table_RecordCount(0, "T020"))
+        Finally
+            CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BatchModeGathersUpdatesAndRunsThemAtOnce()
         _access._bln一括更新モード = True
         For intKey As Integer = 3 To 4
