@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports Xunit
 
@@ -133,32 +132,29 @@ Public Class OLEAccessTests
 
     <Fact>
     Public Sub AddNewEditAndDeleteWriteTheRows()
-        Dim culture As CultureInfo = CultureInfo.CurrentCulture
         ' Day-first dates, which Jet does not read.
-        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
-        Try
-            _access.AddNew_Recordset(1)
-            _access.Recordset_Field_SetValue(1, "a001", "d'")
-            _access.Recordset_Field_SetValue(1, "l002", 5)
-            _access.Recordset_Field_SetValue(1, "d003", #12/15/2026#)
-            _access.Recordset_Field_SetValue(1, "o004", 6.5)
-            Assert.Equal("d'", _access.Recordset_Field_GetValue(1, "a001"))
-            Assert.Equal(0, _access.Recordset_Field_GetValue(1, "i005"))
-            _access.Update_Recordset(1)
-            Assert.Equal(#12/15/2026#, QueryScalar(_data, "SELECT d003 FROM T010 WHERE a001 = 'd''' AND l002 = 5 AND o004 = 6.5"))
+        WithDayFirstDates(
+            Sub()
+                _access.AddNew_Recordset(1)
+                _access.Recordset_Field_SetValue(1, "a001", "d'")
+                _access.Recordset_Field_SetValue(1, "l002", 5)
+                _access.Recordset_Field_SetValue(1, "d003", #12/15/2026#)
+                _access.Recordset_Field_SetValue(1, "o004", 6.5)
+                Assert.Equal("d'", _access.Recordset_Field_GetValue(1, "a001"))
+                Assert.Equal(0, _access.Recordset_Field_GetValue(1, "i005"))
+                _access.Update_Recordset(1)
+                Assert.Equal(#12/15/2026#, QueryScalar(_data, "SELECT d003 FROM T010 WHERE a001 = 'd''' AND l002 = 5 AND o004 = 6.5"))
 
-            _access.Seek_Recordset(1, "=", "d'", 5)
-            _access.Edit_Recordset(1)
-            _access.Recordset_Field_SetValue(1, "o004", 7.5)
-            _access.Recordset_Field_SetValue(1, "d003", #3/1/2026#)
-            Assert.Equal(7.5, _access.Recordset_Field_GetValue(1, "o004"))
-            Assert.Equal("d'", _access.Recordset_Field_GetValue(1, "a001"))
-            _access.Update_Recordset(1)
-            Assert.Equal(7.5, QueryScalar(_data, "SELECT o004 FROM T010 WHERE a001 = 'd'''"))
-            Assert.Equal(#3/1/2026#, QueryScalar(_data, "SELECT d003 FROM T010 WHERE a001 = 'd'''"))
-        Finally
-            CultureInfo.CurrentCulture = culture
-        End Try
+                _access.Seek_Recordset(1, "=", "d'", 5)
+                _access.Edit_Recordset(1)
+                _access.Recordset_Field_SetValue(1, "o004", 7.5)
+                _access.Recordset_Field_SetValue(1, "d003", #3/1/2026#)
+                Assert.Equal(7.5, _access.Recordset_Field_GetValue(1, "o004"))
+                Assert.Equal("d'", _access.Recordset_Field_GetValue(1, "a001"))
+                _access.Update_Recordset(1)
+                Assert.Equal(7.5, QueryScalar(_data, "SELECT o004 FROM T010 WHERE a001 = 'd'''"))
+                Assert.Equal(#3/1/2026#, QueryScalar(_data, "SELECT d003 FROM T010 WHERE a001 = 'd'''"))
+            End Sub)
 
         _access.Seek_Recordset(1, "=", "a", 2)
         _access.Delete_Recordset(1)

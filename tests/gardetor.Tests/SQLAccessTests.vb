@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports Xunit
 
@@ -36,6 +35,16 @@ Public Class SQLAccessTests
             _access.MoveNext_Recordset(1)
         Loop
         Return list
+    End Function
+
+    ''' <summary>Runs the statements on database 0, then opens the table as recordset 1 of a new SQLAccess (which reads the new indexes), on the index.</summary>
+    Private Function ReopenedOn(ByVal strTable As String, ByVal strIndex As String, ByVal strSQL As String) As gardetor.SQLAccess
+        _access.Execute_Database(0, strSQL)
+        Dim other As New gardetor.SQLAccess
+        Assert.True(other.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
+        Assert.True(other.OpenRecordset(1, 0, strTable))
+        other.Recordset_Index(1) = strIndex
+        Return other
     End Function
 
     <Fact>
@@ -96,11 +105,7 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub EachTableReadsItsOwnIndexOfTheSameName()
-        _access.Execute_Database(0, "CREATE TABLE T020 (L000 int, A001 nvarchar(10)); CREATE INDEX Key01 ON T020 (A001); INSERT INTO T020 VALUES (7, 'x')")
-        Dim other As New gardetor.SQLAccess
-        Assert.True(other.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
-        Assert.True(other.OpenRecordset(1, 0, "T020"))
-        other.Recordset_Index(1) = "Key01"
+        Dim other As gardetor.SQLAccess = ReopenedOn("T020", "Key01", "CREATE TABLE T020 (L000 int, A001 nvarchar(10)); CREATE INDEX Key01 ON T020 (A001); INSERT INTO T020 VALUES (7, 'x')")
         other.Seek_Recordset(1, "=", "x")
         Assert.Equal(7, other.Recordset_Field_GetValue(1, "L000"))
     End Sub
@@ -184,31 +189,28 @@ Public Class SQLAccessTests
     Public Sub AddNewEditAndDeleteWriteTheRows()
         _access.Execute_Database(0, "ALTER TABLE T010 ADD B004 bit")
         _access.Execute_Database(0, "ALTER TABLE T010 ADD D005 datetime")
-        Dim culture As CultureInfo = CultureInfo.CurrentCulture
         ' Day-first dates, which a server of the default language reads month first.
-        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
-        Try
-            _access.AddNew_Recordset(1)
-            For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}, New With {.Name = "B004", .Value = CObj(True)}, New With {.Name = "D005", .Value = CObj(#3/1/2026#)}}
-                _access.Recordset_Field_SetValue(1, field.Name, field.Value)
-            Next
-            Assert.Equal("f", _access.Recordset_Field_GetValue(1, "A001"))
-            Assert.Equal(0, _access.Recordset_Field_GetValue(1, "O002"))
-            _access.Update_Recordset(1)
-            Assert.Equal(6, _access.Table_RecordCount(0, "T010"))
+        WithDayFirstDates(
+            Sub()
+                _access.AddNew_Recordset(1)
+                For Each field In {New With {.Name = "L000", .Value = CObj(3)}, New With {.Name = "L001", .Value = CObj(1)}, New With {.Name = "L002", .Value = CObj(1)}, New With {.Name = "I000", .Value = CObj(1)}, New With {.Name = "A001", .Value = CObj("f")}, New With {.Name = "B004", .Value = CObj(True)}, New With {.Name = "D005", .Value = CObj(#3/1/2026#)}}
+                    _access.Recordset_Field_SetValue(1, field.Name, field.Value)
+                Next
+                Assert.Equal("f", _access.Recordset_Field_GetValue(1, "A001"))
+                Assert.Equal(0, _access.Recordset_Field_GetValue(1, "O002"))
+                _access.Update_Recordset(1)
+                Assert.Equal(6, _access.Table_RecordCount(0, "T010"))
 
-            _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
-            _access.Edit_Recordset(1)
-            _access.Recordset_Field_SetValue(1, "A001", "g'")
-            Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
-            _access.Update_Recordset(1)
-            _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
-            Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
-            Assert.Equal(True, _access.Recordset_Field_GetValue(1, "B004"))
-            Assert.Equal(#3/1/2026#, _access.Recordset_Field_GetValue(1, "D005"))
-        Finally
-            CultureInfo.CurrentCulture = culture
-        End Try
+                _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
+                _access.Edit_Recordset(1)
+                _access.Recordset_Field_SetValue(1, "A001", "g'")
+                Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
+                _access.Update_Recordset(1)
+                _access.Seek_Recordset(1, "=", 3, 1, 1, 1)
+                Assert.Equal("g'", _access.Recordset_Field_GetValue(1, "A001"))
+                Assert.Equal(True, _access.Recordset_Field_GetValue(1, "B004"))
+                Assert.Equal(#3/1/2026#, _access.Recordset_Field_GetValue(1, "D005"))
+            End Sub)
         _access.Seek_Recordset_SQL(2, "SELECT * FROM T010 WHERE B004 = -1")
         Assert.True(_access.Recordset_EOF(2))
 
@@ -221,29 +223,22 @@ Public Class SQLAccessTests
 
     <Fact>
     Public Sub ADateKeyIsSoughtEditedAndDeletedWithDayFirstDates()
-        _access.Execute_Database(0, "CREATE TABLE T020 (D000 datetime, A001 nvarchar(10)); CREATE UNIQUE INDEX aaaaaT020_PK ON T020 (D000)")
-        Dim access As New gardetor.SQLAccess
-        Assert.True(access.OpenDatabase(0, 0, _database, Nothing, Nothing, "SKDATA0820", "", "", ""))
-        Assert.True(access.OpenRecordset(1, 0, "T020"))
-        access.Recordset_Index(1) = "Key00"
-        Dim culture As CultureInfo = CultureInfo.CurrentCulture
-        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
-        Try
-            access.AddNew_Recordset(1)
-            access.Recordset_Field_SetValue(1, "D000", #3/1/2026#)
-            access.Recordset_Field_SetValue(1, "A001", "h")
-            access.Update_Recordset(1)
-            access.Seek_Recordset(1, "=", #3/1/2026#)
-            access.Edit_Recordset(1)
-            access.Recordset_Field_SetValue(1, "A001", "i")
-            access.Update_Recordset(1)
-            access.Seek_Recordset(1, "=", #3/1/2026#)
-            Assert.Equal("i", access.Recordset_Field_GetValue(1, "A001"))
-            access.Delete_Recordset(1)
-            Assert.Equal(0, access.Table_RecordCount(0, "T020"))
-        Finally
-            CultureInfo.CurrentCulture = culture
-        End Try
+        Dim access As gardetor.SQLAccess = ReopenedOn("T020", "Key00", "CREATE TABLE T020 (D000 datetime, A001 nvarchar(10)); CREATE UNIQUE INDEX aaaaaT020_PK ON T020 (D000)")
+        WithDayFirstDates(
+            Sub()
+                access.AddNew_Recordset(1)
+                access.Recordset_Field_SetValue(1, "D000", #3/1/2026#)
+                access.Recordset_Field_SetValue(1, "A001", "h")
+                access.Update_Recordset(1)
+                access.Seek_Recordset(1, "=", #3/1/2026#)
+                access.Edit_Recordset(1)
+                access.Recordset_Field_SetValue(1, "A001", "i")
+                access.Update_Recordset(1)
+                access.Seek_Recordset(1, "=", #3/1/2026#)
+                Assert.Equal("i", access.Recordset_Field_GetValue(1, "A001"))
+                access.Delete_Recordset(1)
+                Assert.Equal(0, access.Table_RecordCount(0, "T020"))
+            End Sub)
     End Sub
 
     <Fact>

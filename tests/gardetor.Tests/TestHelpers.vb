@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports System.Threading
@@ -92,4 +93,15 @@ Public Module TestData
         Dim strPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SkLog.txt")
         Return If(File.Exists(strPath), File.ReadAllText(strPath), "")
     End Function
+
+    ''' <summary>Runs the action with en-GB's day-first dates as the culture, then puts the culture back.</summary>
+    Public Sub WithDayFirstDates(ByVal action As Action)
+        Dim culture As CultureInfo = CultureInfo.CurrentCulture
+        CultureInfo.CurrentCulture = New CultureInfo("en-GB")
+        Try
+            action()
+        Finally
+            CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
 End Module
