@@ -10,16 +10,12 @@ Imports System.Windows.Forms
 ''' ado_field, ado_property) force a call order: CreateTableDef, then the Create/Append pairs, then
 ''' Append_TableDefs.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("56BA9109-0258-4072-B80B-290FF18B9FFC", "6FDC1A09-7587-4CAB-8A3B-BC6D8B61703E", "B12D16F1-2B51-4D3A-8632-80DA3BA86779")> Public Class ADOAccess
+<Microsoft.VisualBasic.ComClass(ADOAccess.ClassId, ADOAccess.InterfaceId, ADOAccess.EventsId)> Public Class ADOAccess
 
     'The following GUIDs are used to identify the classes, interfaces, and event interfaces.
     '<==== MAKE SURE TO REPLACE THEM IF YOU REUSE THIS PROJECT ====>
     '
     Public Const ClassId As String = "56BA9109-0258-4072-B80B-290FF18B9FFC"
-    ''' <summary>
-    ''' These IDs and ClassId must stay equal to the ComClass attribute arguments. Changing any of
-    ''' them changes the COM identity that existing clients are registered against.
-    ''' </summary>
     Public Const InterfaceId As String = "6FDC1A09-7587-4CAB-8A3B-BC6D8B61703E"
     Public Const EventsId As String = "B12D16F1-2B51-4D3A-8632-80DA3BA86779"
     '

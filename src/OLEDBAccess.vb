@@ -2,10 +2,7 @@ Imports SkClasses.Common
 Imports System.Data.OleDb
 Imports System.Windows.Forms
 
-''' <summary>
-''' These three GUIDs must stay identical to ClassId, InterfaceId and EventsId below.
-''' </summary>
-<Microsoft.VisualBasic.ComClass("16f74444-059f-4503-a6f9-a5777d4f71f2", "1823164e-cddc-4502-b60a-71b726de3467", "7533e9d1-8e30-4273-9a7f-44229ea83cef")> _
+<Microsoft.VisualBasic.ComClass(OLEDBAccess.ClassId, OLEDBAccess.InterfaceId, OLEDBAccess.EventsId)> _
 Public Class OLEDBAccess
 
 #Region "COMサービスで必要な定数"
