@@ -1280,14 +1280,14 @@ Public Class SQLAccess : Inherits AccessManager
         Try
             Dim dtmStart As Date = Date.Now, cmd As SqlCommand
             Select Case intDeleteType
-                Case 0 : If Not _bln一括更新モード Then cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
-                Case 1 ' 更新　実行しない
-                Case 2 ' 更新　実行_解放
+                Case UpdateType.通常 : If Not _bln一括更新モード Then cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
+                Case UpdateType.実行しない
+                Case UpdateType.実行_解放
                     If String.IsNullOrWhiteSpace(_strUpdateSQL) Then Exit Sub
                     cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
             End Select
             Dim strSql As String = ""
-            If intDeleteType = 2 Then
+            If intDeleteType = UpdateType.実行_解放 Then
             Else
                 Dim strKey As String = sqlDataReader_Name(intRecordset).Substring(0, 4).ToLower
                 strKey &= vbCr & sqlDataReader_Index(intRecordset).ToLower()
@@ -1343,9 +1343,9 @@ Public Class SQLAccess : Inherits AccessManager
             Dim blnActiveUP As Boolean = False
             If _bln一括更新モード Then
                 Select Case intDeleteType
-                    Case 0, 1
+                    Case UpdateType.通常, UpdateType.実行しない
                         _strUpdateSQL &= ";" & strSql
-                    Case 2
+                    Case UpdateType.実行_解放
                         cmd.CommandText = _strUpdateSQL
                         _strUpdateSQL = ""
                         blnActiveUP = True
@@ -1485,15 +1485,15 @@ Public Class SQLAccess : Inherits AccessManager
         Try
             Dim dtmStart As Date = Date.Now, cmd As SqlCommand
             Select Case intUpdateType
-                Case 0 : If Not _bln一括更新モード Then cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
-                Case 1 ' 更新　実行しない
-                Case 2 ' 更新　実行_解放
+                Case UpdateType.通常 : If Not _bln一括更新モード Then cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
+                Case UpdateType.実行しない
+                Case UpdateType.実行_解放
                     If String.IsNullOrWhiteSpace(_strUpdateSQL) Then Exit Sub
                     cmd = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
             End Select
 
             Dim strSql As String = ""
-            If intUpdateType = 2 Then
+            If intUpdateType = UpdateType.実行_解放 Then
             Else
                 Select Case sqlDataReader_UPDATE(intRecordset)
                     Case "AddNew"
@@ -1744,9 +1744,9 @@ Public Class SQLAccess : Inherits AccessManager
             Dim blnActiveUP As Boolean = False
             If _bln一括更新モード Then
                 Select Case intUpdateType
-                    Case 0, 1
+                    Case UpdateType.通常, UpdateType.実行しない
                         _strUpdateSQL &= ";" & strSql
-                    Case 2
+                    Case UpdateType.実行_解放
                         cmd.CommandText = _strUpdateSQL
                         _strUpdateSQL = ""
                         blnActiveUP = True
