@@ -104,7 +104,7 @@ Public Class SQLAccess : Inherits AccessManager
             ' インデックスフィールド名情報を読み込む
             Dim Index_Field_Name As Dictionary(Of String, String)
             Dim blnFind As Boolean = True
-            Dim retTableName As String = ""
+            Dim strTablePrefix As String = ""
             Select Case strDatabasePassword
                 Case "SKLINK0820" : Index_Field_Name = Index_Field_Name_LINK
                 Case "SKDATA0820" : Index_Field_Name = Index_Field_Name_DATA
@@ -112,18 +112,18 @@ Public Class SQLAccess : Inherits AccessManager
                     Index_Field_Name = Index_Field_Name_DATB
                     Select Case intDatabase
                         Case 50 To 99
-                            retTableName = "T110" : blnFind = Index_Field_Name.ContainsKey(retTableName.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
+                            strTablePrefix = "T110" : blnFind = Index_Field_Name.ContainsKey(strTablePrefix.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
                         Case 20 To 24
-                            retTableName = "T120" : blnFind = Index_Field_Name.ContainsKey(retTableName.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
+                            strTablePrefix = "T120" : blnFind = Index_Field_Name.ContainsKey(strTablePrefix.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
                         Case Else
                     End Select
                 Case "SKDATC0820"
                     Index_Field_Name = Index_Field_Name_DATC
                     Select Case intDatabase
                         Case 100 To 149
-                            retTableName = "T210" : blnFind = Index_Field_Name.ContainsKey(retTableName.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
+                            strTablePrefix = "T210" : blnFind = Index_Field_Name.ContainsKey(strTablePrefix.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
                         Case 30 To 34
-                            retTableName = "T220" : blnFind = Index_Field_Name.ContainsKey(retTableName.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
+                            strTablePrefix = "T220" : blnFind = Index_Field_Name.ContainsKey(strTablePrefix.ToLower & vbCr & "Key00".ToLower & vbCr & 0.ToString)
                         Case Else
                     End Select
                 Case "SKDATD0820" : Index_Field_Name = Index_Field_Name_DATD
@@ -133,32 +133,32 @@ Public Class SQLAccess : Inherits AccessManager
             If Index_Field_Name.Count = 0 Then
                 Dim dsIndex As DataTable = sqlConnection(intDatabase).GetSchema("IndexColumns")
                 Dim strTableName As String = ""
-                Dim ColumnName As String = ""
-                Dim ColumnOrdinal As String = ""
+                Dim strIndex_Name As String = ""
+                Dim strIndex_Field_Name As String = ""
                 Dim strKey As String = ""
                 For ix As Integer = 0 To dsIndex.Rows.Count - 1
                     strTableName = dsIndex.Rows(ix).ItemArray(5).ToString() ''  テーブル名
-                    ColumnName = dsIndex.Rows(ix).ItemArray(2).ToString() '' インデックスフィールド名
-                    If ColumnName = "aaaaa" & strTableName & "_PK" Then ColumnName = "Key00"
-                    ColumnOrdinal = dsIndex.Rows(ix).ItemArray(6).ToString() ''  キーセグメント
+                    strIndex_Name = dsIndex.Rows(ix).ItemArray(2).ToString() '' インデックス名
+                    If strIndex_Name = "aaaaa" & strTableName & "_PK" Then strIndex_Name = "Key00"
+                    strIndex_Field_Name = dsIndex.Rows(ix).ItemArray(6).ToString() '' インデックスフィールド名
                     strKey = dsIndex.Rows(ix).ItemArray(7).ToString() ''  キーセグメント
-                    Index_Field_Name.Add(strTableName.ToLower & vbCr & ColumnName.ToLower & vbCr & strKey, ColumnOrdinal)
+                    Index_Field_Name.Add(strTableName.ToLower & vbCr & strIndex_Name.ToLower & vbCr & strKey, strIndex_Field_Name)
                 Next
                 dsIndex.Dispose()
             ElseIf blnFind = False Then
                 Dim dsIndex As DataTable = sqlConnection(intDatabase).GetSchema("IndexColumns")
                 Dim strTableName As String = ""
-                Dim ColumnName As String = ""
-                Dim ColumnOrdinal As String = ""
+                Dim strIndex_Name As String = ""
+                Dim strIndex_Field_Name As String = ""
                 Dim strKey As String = ""
                 For ix As Integer = 0 To dsIndex.Rows.Count - 1
                     strTableName = dsIndex.Rows(ix).ItemArray(5).ToString() ''  テーブル名
-                    If strTableName.Substring(0, 4).ToLower = retTableName.ToLower Then
-                        ColumnName = dsIndex.Rows(ix).ItemArray(2).ToString() '' インデックスフィールド名
-                        If ColumnName = "aaaaa" & strTableName & "_PK" Then ColumnName = "Key00"
-                        ColumnOrdinal = dsIndex.Rows(ix).ItemArray(6).ToString() ''  キーセグメント
+                    If strTableName.Substring(0, 4).ToLower = strTablePrefix.ToLower Then
+                        strIndex_Name = dsIndex.Rows(ix).ItemArray(2).ToString() '' インデックス名
+                        If strIndex_Name = "aaaaa" & strTableName & "_PK" Then strIndex_Name = "Key00"
+                        strIndex_Field_Name = dsIndex.Rows(ix).ItemArray(6).ToString() '' インデックスフィールド名
                         strKey = dsIndex.Rows(ix).ItemArray(7).ToString() ''  キーセグメント
-                        If Not Index_Field_Name.ContainsKey(retTableName.ToLower & vbCr & ColumnName.ToLower & vbCr & strKey) Then Index_Field_Name.Add(retTableName.ToLower & vbCr & ColumnName.ToLower & vbCr & strKey, ColumnOrdinal)
+                        If Not Index_Field_Name.ContainsKey(strTablePrefix.ToLower & vbCr & strIndex_Name.ToLower & vbCr & strKey) Then Index_Field_Name.Add(strTablePrefix.ToLower & vbCr & strIndex_Name.ToLower & vbCr & strKey, strIndex_Field_Name)
                     End If
                 Next
             End If
@@ -290,10 +290,10 @@ Public Class SQLAccess : Inherits AccessManager
                                         Optional ByVal objKey13 As Object = Nothing)
         Try
             Dim cmd As SqlCommand = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
-            Dim str0 As String = get_Seek_Recordset_Where(intRecordset, strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
+            Dim strWhere As String = get_Seek_Recordset_Where(intRecordset, strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
             Dim Index_Field_Name As Dictionary(Of String, String) = getIndex_Field_Name(intRecordset)
-            Dim str1 As String = get_Seek_Recordset_Order(intRecordset, strComparison, Index_Field_Name, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
-            cmd.CommandText = "SELECT * FROM " & sqlDataReader_Name(intRecordset) & " WITH (NOLOCK) WHERE " & str0 & str1
+            Dim strOrder As String = get_Seek_Recordset_Order(intRecordset, strComparison, Index_Field_Name, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
+            cmd.CommandText = "SELECT * FROM " & sqlDataReader_Name(intRecordset) & " WITH (NOLOCK) WHERE " & strWhere & strOrder
             Dim da As New SqlDataAdapter(cmd)
             _dataTable(intRecordset) = New DataTable
             da.Fill(_dataTable(intRecordset))
@@ -387,10 +387,10 @@ Public Class SQLAccess : Inherits AccessManager
                     Case "<" : strComparison = "<="
                 End Select
             End If
-            Dim str1 As String = get_Seek_Recordset_Order(intRecordset, strComparison, Index_Field_Name, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
-            Dim str0 As String = get_Seek_Recordset_Where(intRecordset, strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
+            Dim strOrder As String = get_Seek_Recordset_Order(intRecordset, strComparison, Index_Field_Name, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
+            Dim strWhere As String = get_Seek_Recordset_Where(intRecordset, strComparison, objKey1, objKey2, objKey3, objKey4, objKey5, objKey6, objKey7, objKey8, objKey9, objKey10, objKey11, objKey12, objKey13)
 
-            cmd.CommandText = "SELECT * FROM " & sqlDataReader_Name(intRecordset) & " WITH (NOLOCK) WHERE " & str0 & str1
+            cmd.CommandText = "SELECT * FROM " & sqlDataReader_Name(intRecordset) & " WITH (NOLOCK) WHERE " & strWhere & strOrder
 
             sqlDataReader_CommandText(intRecordset) = cmd.CommandText
             sqlDataReader_Command(intRecordset) = cmd
@@ -467,14 +467,14 @@ Public Class SQLAccess : Inherits AccessManager
         If Not sqlDataReader(intRecordset).IsClosed Then
             If sqlDataReader(intRecordset).HasRows AndAlso Not sqlDataReader_EOFBOF(intRecordset) Then
                 ' The row that the Seek read is compared first, then the rows after it.
-                Dim proxy = sqlDataReader(intRecordset)
+                Dim reader = sqlDataReader(intRecordset)
                 Do
-                    If proxy("L000") = L000 AndAlso proxy("L001") = L001 AndAlso proxy("L002") = L002 AndAlso
-                        proxy("I000") = I000 AndAlso proxy("A001") = A001 Then
+                    If reader("L000") = L000 AndAlso reader("L001") = L001 AndAlso reader("L002") = L002 AndAlso
+                        reader("I000") = I000 AndAlso reader("A001") = A001 Then
                         blnFound = True
                         Return blnFound
                     End If
-                Loop While proxy.Read()
+                Loop While reader.Read()
             Else
             End If
         End If
@@ -1149,8 +1149,7 @@ Public Class SQLAccess : Inherits AccessManager
         Get
             Try
                 Dim cmd As SqlCommand = sqlConnection(sqlDataReader_Connection(intRecordset)).CreateCommand
-                Dim sqlDataReaderDim = sqlDataReader_CommandText(intRecordset)
-                cmd.CommandText = sqlDataReaderDim
+                cmd.CommandText = sqlDataReader_CommandText(intRecordset)
                 Dim Recordset As SqlDataReader = cmd.ExecuteReader()
                 cmd.Dispose()
                 Dim intCount As Integer
@@ -1301,44 +1300,44 @@ Public Class SQLAccess : Inherits AccessManager
                     Case "SKDATE0820" : Index_Field_Name = Index_Field_Name_DATE
                     Case Else : Index_Field_Name = Index_Field_Name_SYS
                 End Select
-                Dim str1 As String = ""
-                Dim int1 As Integer = 1
-                If Index_Field_Name.ContainsKey(strKey & vbCr & int1.ToString()) Then
-                    Dim str0 As String = Index_Field_Name(strKey & vbCr & int1.ToString())
-                    Dim str2 As String
+                Dim strWhere As String = ""
+                Dim intKey As Integer = 1
+                If Index_Field_Name.ContainsKey(strKey & vbCr & intKey.ToString()) Then
+                    Dim strField As String = Index_Field_Name(strKey & vbCr & intKey.ToString())
+                    Dim strValue As String
                     If blnSQL_DataSet Then
-                        str2 = _dataRow(intRecordset)(str0).ToString
+                        strValue = _dataRow(intRecordset)(strField).ToString
                     Else
-                        str2 = sqlDataReader(intRecordset)(str0).ToString
+                        strValue = sqlDataReader(intRecordset)(strField).ToString
                     End If
-                    Select Case str0.Substring(0, 1).ToLower
+                    Select Case strField.Substring(0, 1).ToLower
                         Case "a", "e", "m"   ''   文字列
-                            str1 = str0 & " = '" & Replace(str2, "'", "''") & "'"
+                            strWhere = strField & " = '" & Replace(strValue, "'", "''") & "'"
                         Case "d"   ''   日付
-                            str1 = str0 & " = '" & CDate(str2).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
+                            strWhere = strField & " = '" & CDate(strValue).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                         Case Else    ''   その他（選択科目はこれにあたる）
-                            str1 = str0 & " = " & ToSqlLiteral(str2)
+                            strWhere = strField & " = " & ToSqlLiteral(strValue)
                     End Select
-                    int1 += 1
-                    Do While Index_Field_Name.ContainsKey(strKey & vbCr & int1.ToString())
-                        str0 = Index_Field_Name(strKey & vbCr & int1.ToString())
+                    intKey += 1
+                    Do While Index_Field_Name.ContainsKey(strKey & vbCr & intKey.ToString())
+                        strField = Index_Field_Name(strKey & vbCr & intKey.ToString())
                         If blnSQL_DataSet Then
-                            str2 = _dataRow(intRecordset)(str0).ToString
+                            strValue = _dataRow(intRecordset)(strField).ToString
                         Else
-                            str2 = sqlDataReader(intRecordset)(str0).ToString
+                            strValue = sqlDataReader(intRecordset)(strField).ToString
                         End If
-                        Select Case str0.Substring(0, 1).ToLower
+                        Select Case strField.Substring(0, 1).ToLower
                             Case "a", "e", "m"   ''   文字列
-                                str1 &= " AND " & str0 & " = '" & Replace(str2, "'", "''") & "'"
+                                strWhere &= " AND " & strField & " = '" & Replace(strValue, "'", "''") & "'"
                             Case "d"   ''   日付
-                                str1 &= " AND " & str0 & " = '" & CDate(str2).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
+                                strWhere &= " AND " & strField & " = '" & CDate(strValue).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                             Case Else    ''   その他（選択科目はこれにあたる）
-                                str1 &= " AND " & str0 & " = " & ToSqlLiteral(str2)
+                                strWhere &= " AND " & strField & " = " & ToSqlLiteral(strValue)
                         End Select
-                        int1 += 1
+                        intKey += 1
                     Loop
                 End If
-                strSql = "DELETE FROM " & sqlDataReader_Name(intRecordset) & " WHERE " & str1
+                strSql = "DELETE FROM " & sqlDataReader_Name(intRecordset) & " WHERE " & strWhere
             End If
             Dim blnActiveUP As Boolean = False
             If _bln一括更新モード Then
@@ -1708,35 +1707,35 @@ Public Class SQLAccess : Inherits AccessManager
                             Case Else : Index_Field_Name = Index_Field_Name_SYS
                         End Select
 
-                        Dim str1 As String = ""
-                        Dim int1 As Integer = 1
+                        Dim strWhere As String = ""
+                        Dim intKey As Integer = 1
 
                         ''  仮　現在のindex名から14文字をPKとしキーを見つける
-                        If Index_Field_Name.ContainsKey(strKey & vbCr & int1.ToString()) Then
+                        If Index_Field_Name.ContainsKey(strKey & vbCr & intKey.ToString()) Then
                             ''  段取り　データリーダーの項目名を回収する
-                            Dim str0 As String = Index_Field_Name(strKey & vbCr & int1.ToString())
-                            Select Case str0.Substring(0, 1).ToLower
+                            Dim strField As String = Index_Field_Name(strKey & vbCr & intKey.ToString())
+                            Select Case strField.Substring(0, 1).ToLower
                                 Case "a", "e", "m"   ''   文字列
-                                    str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
+                                    strWhere = Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString())).ToString, "'", "''") & "'"
                                 Case "d"   ''   日付
-                                    str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
+                                    strWhere = Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                 Case Else    ''   その他（選択科目はこれにあたる）
-                                    str1 = Index_Field_Name(strKey & vbCr & int1.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())))
+                                    strWhere = Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString())))
                             End Select
-                            int1 += 1
-                            Do While Index_Field_Name.ContainsKey(strKey & vbCr & int1.ToString())
-                                Select Case Index_Field_Name(strKey & vbCr & int1.ToString()).Substring(0, 1).ToLower
+                            intKey += 1
+                            Do While Index_Field_Name.ContainsKey(strKey & vbCr & intKey.ToString())
+                                Select Case Index_Field_Name(strKey & vbCr & intKey.ToString()).Substring(0, 1).ToLower
                                     Case "a", "e", "m"   ''   文字列
-                                        str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())).ToString, "'", "''") & "'"
+                                        strWhere &= " AND " & Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = '" & Replace(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString())).ToString, "'", "''") & "'"
                                     Case "d"   ''   日付
-                                        str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
+                                        strWhere &= " AND " & Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = '" & CDate(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString()))).ToString("yyyy-MM-ddTHH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
                                     Case Else    ''   その他（選択科目はこれにあたる）
-                                        str1 &= " AND " & Index_Field_Name(strKey & vbCr & int1.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & int1.ToString())))
+                                        strWhere &= " AND " & Index_Field_Name(strKey & vbCr & intKey.ToString()) & " = " & ToSqlLiteral(sqlDataReader(intRecordset).Item(Index_Field_Name(strKey & vbCr & intKey.ToString())))
                                 End Select
-                                int1 += 1
+                                intKey += 1
                             Loop
                         End If
-                        strSql = "UPDATE " & sqlDataReader_Name(intRecordset) & " SET " & strS & " WHERE " & str1
+                        strSql = "UPDATE " & sqlDataReader_Name(intRecordset) & " SET " & strS & " WHERE " & strWhere
                     Case Else
 
                 End Select
