@@ -353,20 +353,20 @@ Imports System.Windows.Forms
             ''ADOデータベースクローズ
             ' On SQL Server no DAO database or recordset was opened, so the scan is skipped.
             Dim blnClosed As Boolean = _blnSQLClient_OLEDB
-            Dim db_lngMax_rsclose As Integer
+            Dim intRecordsetNo As Integer
             ' The scan repeats after any recordset is closed and ends only when a full pass closes
             ' none. Recordsets not registered in ado_recordset_name are left for Close to handle.
             While blnClosed = False
                 blnClosed = True
-                For Each instance2 As DAO.Recordset In ado_db(intDatabase).Recordsets
-                    For Each s As DictionaryEntry In ado_recordset_name
-                        If s.Value = instance2.Name Then
+                For Each objRecordset As DAO.Recordset In ado_db(intDatabase).Recordsets
+                    For Each hashEntry As DictionaryEntry In ado_recordset_name
+                        If hashEntry.Value = objRecordset.Name Then
                             ' Only recordsets registered against this database number are closed,
                             ' so a recordset with the same name under another database is left
                             ' open.
-                            If ado_recordset_database(s.Key) = intDatabase.ToString Then
-                                db_lngMax_rsclose = s.Key
-                                Call Close_Recordset(db_lngMax_rsclose)
+                            If ado_recordset_database(hashEntry.Key) = intDatabase.ToString Then
+                                intRecordsetNo = hashEntry.Key
+                                Call Close_Recordset(intRecordsetNo)
                                 blnClosed = False
                                 Exit For
                             End If
@@ -1122,9 +1122,9 @@ Imports System.Windows.Forms
                     ' GetSchema("Indexes") returns one row per index column. CopyToDataTable
                     ' raises InvalidOperationException when the table has no index rows; that
                     ' error is caught below, and the cache keeps its previous names.
-                    Dim dtIsubAno As DataTable = lstADO管理テーブル(intRecordset).connection.GetSchema("Indexes").Select("TABLE_NAME = '" & lstADO管理テーブル(intRecordset).テーブル名 & "'").CopyToDataTable
+                    Dim dtIndexes As DataTable = lstADO管理テーブル(intRecordset).connection.GetSchema("Indexes").Select("TABLE_NAME = '" & lstADO管理テーブル(intRecordset).テーブル名 & "'").CopyToDataTable
                     Dim intCNT As Integer = -1
-                    For Each row As Object In dtIsubAno.Rows
+                    For Each row As Object In dtIndexes.Rows
                         ' Columns are taken in the row order the schema returns, and Seek pairs
                         ' objKey1 with the first of them, objKey2 with the second, and so on.
                         If row("INDEX_NAME") = value Then
@@ -1602,8 +1602,7 @@ Imports System.Windows.Forms
         ' runtime wrapper reference; otherwise one reference is released. Because o is ByRef, the
         ' caller's field or slot is cleared.
         If Not o Is Nothing Then
-            Dim comObjFlg As Boolean = Marshal.IsComObject(o)
-            If comObjFlg Then
+            If Marshal.IsComObject(o) Then
                 If force Then
                     Marshal.FinalReleaseComObject(o)
                 Else
