@@ -286,7 +286,6 @@ Public Class OLEDBAccess
     End Property
 
     Public Function CreateTableDef_CopyFrom(ByVal intDataBase As Integer, ByVal strTable As String, ByVal intFromDataBase As Integer, ByVal strFromTable As String) As Boolean
-        Dim ado_table As DAO.TableDef
         Try
             ado_tabledef = ado_db(intDataBase).CreateTableDef(strTable, Reflection.Missing.Value, Reflection.Missing.Value, Reflection.Missing.Value)
             For Each ado_index As DAO.Index In ado_db(intFromDataBase).TableDefs.Item(strFromTable).Indexes
@@ -795,7 +794,7 @@ Public Class OLEDBAccess
                 ' Index columns come from the OLE DB "Indexes" schema for this table.
                 ' CopyToDataTable throws when no schema rows match, and the catch below keeps the
                 ' previous field list.
-                Dim indexes As DataTable = DataTableExtensions.CopyToDataTable(lstADO管理テーブル(intRecordset).connection.GetSchema("Indexes").Select("TABLE_NAME = '" & lstADO管理テーブル(intRecordset).テーブル名 & "'"))
+                Dim indexes As DataTable = lstADO管理テーブル(intRecordset).connection.GetSchema("Indexes").Select("TABLE_NAME = '" & lstADO管理テーブル(intRecordset).テーブル名 & "'").CopyToDataTable
                 Dim i As Integer = -1
                 For Each row In indexes.Rows
                     ' Collects COLUMN_NAME for every row of the chosen index, in the order the
