@@ -322,8 +322,7 @@ Public Class SQLAccess : Inherits AccessManager
                 End If
             End If
             sqlDataReader(intRecordset) = cmd.ExecuteReader()
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
             If sqlDataReader(intRecordset).HasRows Then
             Else
             End If
@@ -406,8 +405,7 @@ Public Class SQLAccess : Inherits AccessManager
                 Dim timeTaken As TimeSpan = Date.Now - dtmStart
                 System.IO.File.AppendAllText("SQL Server実行結果ログ.txt", vbCrLf & timeTaken.TotalMilliseconds & vbTab & cmd.CommandText)
             End If
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
 
             If sqlDataReader(intRecordset).HasRows Then
             Else
@@ -860,7 +858,7 @@ Public Class SQLAccess : Inherits AccessManager
             End If
             sqlDataReader(intRecordset) = cmd.ExecuteReader()
             cmd.Dispose()
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read() : sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
@@ -1036,8 +1034,7 @@ Public Class SQLAccess : Inherits AccessManager
             End If
             sqlDataReader(intRecordset) = cmd.ExecuteReader()
             cmd.Dispose()
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
@@ -1083,8 +1080,7 @@ Public Class SQLAccess : Inherits AccessManager
             End If
             sqlDataReader(intRecordset) = cmd.ExecuteReader()
             cmd.Dispose()
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
@@ -1097,8 +1093,7 @@ Public Class SQLAccess : Inherits AccessManager
     '******************************************************************************
     Public Sub MoveNext_Recordset(intRecordset As Integer)
         Try
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
@@ -1111,8 +1106,7 @@ Public Class SQLAccess : Inherits AccessManager
     '******************************************************************************
     Public Sub MovePrevious_Recordset(intRecordset As Integer)
         Try
-            Dim eof As Boolean = Not sqlDataReader(intRecordset).Read()
-            sqlDataReader_EOFBOF(intRecordset) = eof
+            sqlDataReader_EOFBOF(intRecordset) = Not sqlDataReader(intRecordset).Read()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
@@ -1444,8 +1438,7 @@ Public Class SQLAccess : Inherits AccessManager
         Try
             Dim cmd As SqlCommand = sqlConnection(intDatabase).CreateCommand
             cmd.CommandText = "SELECT COUNT(*) FROM " & strTableName
-            Dim totalRows As Integer = cmd.ExecuteScalar()
-            Return totalRows
+            Return cmd.ExecuteScalar()
         Catch ex As Exception
             _myEventlog.WriteEntry(ex.Message, EventLogEntryType.Warning)
             _myFilelog.Append(ex.Message, EventLogEntryType.Warning)
